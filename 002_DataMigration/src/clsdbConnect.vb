@@ -319,6 +319,25 @@ Public Class clsdbConnect
             Return 0
         End Try
     End Function
+    Function GetUID(ByVal Unit As String) As Integer
+        Try
+
+            Dim str As String = "SELECT [UnitId] FROM [tblUnit] WHERE [Unit]=@Unit"
+            OpenConnection()
+            Dim cmd As New SqlCommand(str, cn)
+            cmd.Parameters.AddWithValue("@Unit", If(Unit, ""))
+            Dim retval As Object
+            retval = cmd.ExecuteScalar()
+            If IsDBNull(retval) Then
+                Return 0
+            End If
+            Return retval
+
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Return 0
+        End Try
+    End Function
     ''' <summary>
     ''' Single-argument overload: finds the ID of a batch code, not the next number.
     ''' </summary>
