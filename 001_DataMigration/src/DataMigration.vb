@@ -221,12 +221,12 @@ Public Class DataMigration
             ' quits. Without this, an Excel process can stay running.
             GC.Collect()
             GC.WaitForPendingFinalizers()
-            Marshal.ReleaseComObject(xlRange)
-            Marshal.ReleaseComObject(xlWorkSheet)
+            If Marshal.IsComObject(xlRange) Then Marshal.ReleaseComObject(xlRange)
+            If Marshal.IsComObject(xlWorkSheet) Then Marshal.ReleaseComObject(xlWorkSheet)
             xlWorkBook.Close()
-            Marshal.ReleaseComObject(xlWorkBook)
+            If Marshal.IsComObject(xlWorkBook) Then Marshal.ReleaseComObject(xlWorkBook)
             xlApp.Quit()
-            Marshal.ReleaseComObject(xlApp)
+            If Marshal.IsComObject(xlApp) Then Marshal.ReleaseComObject(xlApp)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -551,12 +551,12 @@ Public Class DataMigration
         pb.Visible = False
         GC.Collect()
         GC.WaitForPendingFinalizers()
-        Marshal.ReleaseComObject(xlRange)
-        Marshal.ReleaseComObject(xlWorkSheet)
+        If Marshal.IsComObject(xlRange) Then Marshal.ReleaseComObject(xlRange)
+        If Marshal.IsComObject(xlWorkSheet) Then Marshal.ReleaseComObject(xlWorkSheet)
         xlWorkBook.Close()
-        Marshal.ReleaseComObject(xlWorkBook)
+        If Marshal.IsComObject(xlWorkBook) Then Marshal.ReleaseComObject(xlWorkBook)
         xlApp.Quit()
-        Marshal.ReleaseComObject(xlApp)
+        If Marshal.IsComObject(xlApp) Then Marshal.ReleaseComObject(xlApp)
     End Sub
 
     Private Sub btnExport1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport1.Click
@@ -754,12 +754,12 @@ Public Class DataMigration
         pb.Visible = False
         GC.Collect()
         GC.WaitForPendingFinalizers()
-        Marshal.ReleaseComObject(xlRange)
-        Marshal.ReleaseComObject(xlWorkSheet)
+        If Marshal.IsComObject(xlRange) Then Marshal.ReleaseComObject(xlRange)
+        If Marshal.IsComObject(xlWorkSheet) Then Marshal.ReleaseComObject(xlWorkSheet)
         xlWorkBook.Close()
-        Marshal.ReleaseComObject(xlWorkBook)
+        If Marshal.IsComObject(xlWorkBook) Then Marshal.ReleaseComObject(xlWorkBook)
         xlApp.Quit()
-        Marshal.ReleaseComObject(xlApp)
+        If Marshal.IsComObject(xlApp) Then Marshal.ReleaseComObject(xlApp)
     End Sub
 
     Private Sub btnExport2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport2.Click

@@ -148,13 +148,13 @@ Public Class DataMigration
             GC.Collect()
             GC.WaitForPendingFinalizers()
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
-            Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
+            If Runtime.InteropServices.Marshal.IsComObject(excelRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
+            If Runtime.InteropServices.Marshal.IsComObject(ObjWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
             ObjWorkBook.Close()
-            Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
+            If Runtime.InteropServices.Marshal.IsComObject(ObjWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
 
             ObjExcel.Quit()
-            Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
+            If Runtime.InteropServices.Marshal.IsComObject(ObjExcel) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -348,13 +348,13 @@ Public Class DataMigration
         GC.Collect()
         GC.WaitForPendingFinalizers()
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
+        If Runtime.InteropServices.Marshal.IsComObject(excelRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
         ObjWorkBook.Close()
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
 
         ObjExcel.Quit()
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjExcel) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
 
     End Sub
 
@@ -539,13 +539,13 @@ Public Class DataMigration
         GC.Collect()
         GC.WaitForPendingFinalizers()
 
-        Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
+        If Runtime.InteropServices.Marshal.IsComObject(excelRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(excelRange)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkSheet)
         ObjWorkBook.Close()
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjWorkBook)
 
         ObjExcel.Quit()
-        Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
+        If Runtime.InteropServices.Marshal.IsComObject(ObjExcel) Then Runtime.InteropServices.Marshal.ReleaseComObject(ObjExcel)
     End Sub
 
     Private Sub btnExport2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport2.Click

@@ -206,12 +206,12 @@ Public Class DataMigration
             ' running after this method returns.
             GC.Collect()
             GC.WaitForPendingFinalizers()
-            Marshal.ReleaseComObject(oRange) 'RELEASE
-            Marshal.ReleaseComObject(oSheet) 'RELEASE
+            If Marshal.IsComObject(oRange) Then Marshal.ReleaseComObject(oRange) 'RELEASE
+            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet) 'RELEASE
             oWB.Close() 'CLOSE WORKBOOK
-            Marshal.ReleaseComObject(oWB) 'RELEASE 
+            If Marshal.IsComObject(oWB) Then Marshal.ReleaseComObject(oWB) 'RELEASE 
             oXL.Quit()
-            Marshal.ReleaseComObject(oXL) 'RELEASE
+            If Marshal.IsComObject(oXL) Then Marshal.ReleaseComObject(oXL) 'RELEASE
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -487,12 +487,12 @@ Public Class DataMigration
         pb.Visible = False
         GC.Collect()
         GC.WaitForPendingFinalizers()
-        Marshal.ReleaseComObject(oRange) 'RELEASE
-        Marshal.ReleaseComObject(oSheet) 'RELEASE
+        If Marshal.IsComObject(oRange) Then Marshal.ReleaseComObject(oRange) 'RELEASE
+        If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet) 'RELEASE
         oWB.Close() 'CLOSE WORKBOOK
-        Marshal.ReleaseComObject(oWB) 'RELEASE 
+        If Marshal.IsComObject(oWB) Then Marshal.ReleaseComObject(oWB) 'RELEASE 
         oXL.Quit()
-        Marshal.ReleaseComObject(oXL) 'RELEASE
+        If Marshal.IsComObject(oXL) Then Marshal.ReleaseComObject(oXL) 'RELEASE
     End Sub
 
     ''' <summary>
@@ -683,12 +683,12 @@ Public Class DataMigration
         pb.Visible = False
         GC.Collect()
         GC.WaitForPendingFinalizers()
-        Marshal.ReleaseComObject(oRange) 'RELEASE
-        Marshal.ReleaseComObject(oSheet) 'RELEASE
+        If Marshal.IsComObject(oRange) Then Marshal.ReleaseComObject(oRange) 'RELEASE
+        If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet) 'RELEASE
         oWB.Close() 'CLOSE WORKBOOK
-        Marshal.ReleaseComObject(oWB) 'RELEASE 
+        If Marshal.IsComObject(oWB) Then Marshal.ReleaseComObject(oWB) 'RELEASE 
         oXL.Quit()
-        Marshal.ReleaseComObject(oXL) 'RELEASE
+        If Marshal.IsComObject(oXL) Then Marshal.ReleaseComObject(oXL) 'RELEASE
     End Sub
 
     ''' <summary>

@@ -222,16 +222,16 @@ Public Class DataMigration
 
 
             'release com objects to fully kill excel process from running in the background
-            Runtime.InteropServices.Marshal.ReleaseComObject(range)
-            Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
+            If Runtime.InteropServices.Marshal.IsComObject(range) Then Runtime.InteropServices.Marshal.ReleaseComObject(range)
+            If Runtime.InteropServices.Marshal.IsComObject(xlWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
 
             'close and release
             xlWorkBook.Close()
-            Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
+            If Runtime.InteropServices.Marshal.IsComObject(xlWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
 
             'quit and release
             xlApp.Quit()
-            Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+            If Runtime.InteropServices.Marshal.IsComObject(xlApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -486,16 +486,16 @@ Public Class DataMigration
         'cleanup
 
         'release com objects to fully kill excel process from running in the background
-        Runtime.InteropServices.Marshal.ReleaseComObject(range)
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
+        If Runtime.InteropServices.Marshal.IsComObject(range) Then Runtime.InteropServices.Marshal.ReleaseComObject(range)
+        If Runtime.InteropServices.Marshal.IsComObject(xlWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
 
         'close and release
         xlWorkBook.Close()
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
+        If Runtime.InteropServices.Marshal.IsComObject(xlWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
 
         'quit and release
         xlApp.Quit()
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+        If Runtime.InteropServices.Marshal.IsComObject(xlApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
     End Sub
 
     Private Sub btnExport1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport1.Click
@@ -687,16 +687,16 @@ Public Class DataMigration
         'cleanup
 
         'release com objects to fully kill excel process from running in the background
-        Runtime.InteropServices.Marshal.ReleaseComObject(range)
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
+        If Runtime.InteropServices.Marshal.IsComObject(range) Then Runtime.InteropServices.Marshal.ReleaseComObject(range)
+        If Runtime.InteropServices.Marshal.IsComObject(xlWorkSheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkSheet)
 
         'close and release
         xlWorkBook.Close()
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
+        If Runtime.InteropServices.Marshal.IsComObject(xlWorkBook) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlWorkBook)
 
         'quit and release
         xlApp.Quit()
-        Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+        If Runtime.InteropServices.Marshal.IsComObject(xlApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
     End Sub
 
     Private Sub btnExport2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport2.Click
