@@ -1,13 +1,155 @@
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
     Private Const Setup As String = "TPPSETUP", Prefix As String = "TPP"
+    Private Shared ReadOnly Workbook As String = Harness.Fixture("001.xlsx")
+    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
+    Private Const Done As String = "Migration Completed"
+
+    <Fact>
+    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Messages)
+            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
+            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
+            Assert.Equal("DMT (PHARMACY) [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
+            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("TPPDEMO", Global.DataMigration.modGlobal.DatabaseName)
+
+            company.SelectedIndex = 1
+            Assert.Equal("DMT (PHARMACY) [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
+            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("TPPTWO", Global.DataMigration.modGlobal.DatabaseName)
+        End Using
+    End Sub
 
     <Fact>
     Public Sub LoadItemsWithoutAPathAsksForTheFile()
         Using h As New Harness(Setup, Prefix)
             Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
+            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad", Workbook))
+            Dim columns As String() = {"SlNo", "ItemCode", "ItemName", "Category", "PRate", "SRate", "MRP", "Unit", "CRatio", "SaleUnit", "HSNCode", "GST", "Cess", "MNF", "Composition", "BatchCode", "ExpDate", "SOH", "CostCenter"}
+            Dim rows As String() = h.Cells("dgv", columns)
+            Assert.Equal(6, rows.Length)
+            Assert.Equal("1|A001|Paracetamol 500|TABLETS|10|12.5|15|BOX|10|STRIP|3004|12|1|CIPLA|Paracetamol IP|B001|31/12/2027|40|SHOP", rows(0))
+            Assert.Equal("2|A002|A002|<NONE>|0|0|0|NOS|1|NOS|<NONE>|0|0|<NONE>||||0|MAIN", rows(1))
+            Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
+        Using h As New Harness(Setup, Prefix)
+            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("001-items.tsv"))
+            Assert.Single(shown)
+            Assert.NotEqual("Select Data Migration XL file", shown(0))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadLedgersTakesTheSheetOrTheChosenGroupTypeAndState()
+        Using h As New Harness(Setup, Prefix)
+            Dim columns As String() = {"LedgerName", "AliasName", "AccountGroup", "Type", "OpBalance", "State", "GSTIN", "Address", "MobileNo", "PhoneNo", "EmailId", "LCostCenter", "Area"}
+            Assert.Empty(h.Load("btnLoad1", Workbook))
+            Dim rows As String() = h.Cells("dgv1", columns)
+            Assert.Equal(7, rows.Length)
+            Assert.Equal("Ravi Stores|Ravi Stores|CUSTOMER|Dr|500|Kerala - 32|32AAACR1234A1Z5|Main Road|9000000001|484 2345678|accounts.ravi.stores@example.i|MAIN|<NONE>", rows(0))
+            Assert.Equal("Kumar Agencies|Kumar|SUPPLIER|Cr|250|Tamil nadu - 33||||||BRANCH|NORTH", rows(1))
+            Assert.Equal("Last One|Last One|SUPPLIER|Cr|0|Kerala - 32||||||MAIN|<NONE>", rows(6))
+
+            h.Find(Of ComboBox)("cboAccountGroup").Text = "CUSTOMER"
+            h.Find(Of ComboBox)("cboDrCr").Text = "Dr"
+            h.Find(Of ComboBox)("cboState").Text = "Goa - 30"
+            Assert.Empty(h.Click("btnLoad1"))
+            Assert.Equal({"CUSTOMER|Dr|Goa - 30", "CUSTOMER|Dr|Tamil nadu - 33"}, h.Cells("dgv1", "AccountGroup", "Type", "State").Take(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad2", Workbook))
+            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
+                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
+            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
+            Assert.Empty(h.Click("btnLoad2"))
+            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport"))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+            Dim code As String = LongCode.Substring(0, 50)
+            Assert.Equal({"1|A001|Paracetamol 500|2|TABLETS|15|12.5|10|2|3004|12|6|6|1|BOX|2|CIPLA|STRIP|10|Paracetamol IP",
+                          "2|A002|A002|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
+                          "3|" & code & "|" & code & "|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
+                          "4|A004|Dolo|2|TABLETS|7|6|5|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
+                          "5|A005|Other|1|<NONE>|1|1|1|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|"},
+                         h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[Unit],[MnfID],[Mnf],[SaleUnit],[CRatio],[Composition] FROM [tblItemMaster] ORDER BY [ItemID]"))
+            ' B001 belongs to A001, so A005 gets no batch row of its own.
+            Assert.Equal({"1|MB|B001|1|10|10|12.5|15|10|31/12/2027", "2|MB|B002|4|5|5|6|7|1|"},
+                         h.Rows("SELECT [BatchId],[BatchType],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[CRatio],[ExpDate] FROM [tblBatch] ORDER BY [BatchId]"))
+            Assert.Equal({"2|TABLETS"}, h.Rows("SELECT [CategoryID],[Category] FROM [tblCategories] WHERE [CategoryID] > 1"))
+            Assert.Equal({"2|CIPLA"}, h.Rows("SELECT [MnfId],[Mnf] FROM [tblMnf] WHERE [MnfId] > 1"))
+            Assert.Equal({"2|3004|12|12|6|6|1"}, h.Rows("SELECT [HSNId],[HSNCode],[GSTPer],[IGSTPer],[CGSTPer],[SGSTPer],[CessPer] FROM [tblHSN] WHERE [HSNId] > 1"))
+            Assert.Equal({"2|SHOP"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
+            Assert.Equal({"2|BOX", "3|STRIP"}, h.Rows("SELECT [UnitId],[Unit] FROM [tblUnit] WHERE [UnitId] > 1 ORDER BY [UnitId]"))
+            ' Stock needs a batch code and an expiry date: A004 has none.
+            Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/01/2026 00:00:00", "2|5|MB|B001|2|1|2|1|31/12/2027|04/01/2026 00:00:00"},
+                         h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[PRate],[PValue],[CostCenterId],[ExpDate],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport2"))
+            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
+            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
+                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportLedgersWritesLedgersAndOpeningBalances()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            h.Click("btnExport2")
+            h.Load("btnLoad1", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport1"))
+            Assert.Equal(0, h.Grid("dgv1").Rows.Count)
+            Assert.Equal({"2|RAVI STORES|RAVI STORES|10|CUSTOMER|Dr|500|1|<NONE>|Kerala - 32|1",
+                          "3|KUMAR AGENCIES|KUMAR|11|SUPPLIER|Cr|250|2|NORTH|Tamil nadu - 33|2",
+                          "4|LOCAL DEBTOR|LOCAL DEBTOR|101|Sundry Debtors Kerala|Cr|0|1|<NONE>|Kerala - 32|1",
+                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0|1|<NONE>|Kerala - 32|1"},
+                         h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[AreaID],[Area],[State],[CostCenterIds] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
+            Assert.Equal({"2|NORTH"}, h.Rows("SELECT [AreaID],[Area] FROM [tblArea] WHERE [AreaID] > 1"))
+            Assert.Equal({"2|BRANCH"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
+            Assert.Equal({"1|1|Dr|2||500|2|1|04/01/2026 00:00:00", "2|2|Cr|1|500||2|1|04/01/2026 00:00:00",
+                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00"},
+                         h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[CostCenterId],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub
 End Class

@@ -1,13 +1,176 @@
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
     Private Const Setup As String = "TPGSETUP", Prefix As String = "VALNOLIA"
+    Private Shared ReadOnly Workbook As String = Harness.Fixture("002.xlsx")
+    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
+    Private Const Done As String = "Migration Completed"
+
+    <Fact>
+    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Messages)
+            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
+            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
+            Assert.Equal("DMT (PREMIUM) [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
+            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("VALNOLIADEMO", Global.DataMigration.modGlobal.DatabaseName)
+            Assert.Equal({True, False, True}, {"chkBatchCode", "chkMMRP", "chkExpiry"}.Select(Function(c) h.Find(Of CheckBox)(c).Checked))
+
+            company.SelectedIndex = 1
+            Assert.Equal("DMT (PREMIUM) [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
+            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("VALNOLIATWO", Global.DataMigration.modGlobal.DatabaseName)
+            Assert.Equal({False, True, False}, {"chkBatchCode", "chkMMRP", "chkExpiry"}.Select(Function(c) h.Find(Of CheckBox)(c).Checked))
+        End Using
+    End Sub
 
     <Fact>
     Public Sub LoadItemsWithoutAPathAsksForTheFile()
         Using h As New Harness(Setup, Prefix)
             Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
+            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad", Workbook))
+            Dim columns As String() = {"SlNo", "ItemCode", "ItemName", "Category", "PRate", "SRate", "MRP", "Unit", "HSNCode", "GST", "Cess", "MNF", "SOH", "BarcodeType", "BatchCode", "PLUNo", "CostCenter", "Size", "Pack", "SaleUnit"}
+            Dim rows As String() = h.Cells("dgv", columns)
+            Assert.Equal(6, rows.Length)
+            Assert.Equal("1|A001|Paracetamol 500|TABLETS|10|12.5|15|BOX|3004|12|1|CIPLA|40|1|B001|P1|SHOP|L|2|STRIP", rows(0))
+            Assert.Equal("2|A002|A002|<NONE>|0|0|0|BASIC|<NONE>|0|0|<NONE>|0|0|||MAIN|<NA>|1|BASIC", rows(1))
+            Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
+        Using h As New Harness(Setup, Prefix)
+            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("002-items.tsv"))
+            Assert.Single(shown)
+            Assert.NotEqual("Select Data Migration XL file", shown(0))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadLedgersTakesTheSheetOrTheChosenGroupTypeAndState()
+        Using h As New Harness(Setup, Prefix)
+            Dim columns As String() = {"LedgerName", "AliasName", "AccountGroup", "Type", "OpBalance", "State", "GSTIN", "Address", "MobileNo", "PhoneNo", "EmailId", "LCostCenter", "Area"}
+            Assert.Empty(h.Load("btnLoad1", Workbook))
+            Dim rows As String() = h.Cells("dgv1", columns)
+            Assert.Equal(7, rows.Length)
+            Assert.Equal("Ravi Stores|Ravi Stores|CUSTOMER|Dr|500|Kerala - 32|32AAACR1234A1Z5|Main Road|9000000001|484 2345678|accounts.ravi.stores@example.i|MAIN|<NONE>", rows(0))
+            Assert.Equal("Kumar Agencies|Kumar|SUPPLIER|Cr|250|Tamil nadu - 33||||||BRANCH|NORTH", rows(1))
+            Assert.Equal("Last One|Last One|SUPPLIER|Cr|0|Kerala - 32||||||MAIN|<NONE>", rows(6))
+
+            h.Find(Of ComboBox)("cboAccountGroup").Text = "CUSTOMER"
+            h.Find(Of ComboBox)("cboDrCr").Text = "Dr"
+            h.Find(Of ComboBox)("cboState").Text = "Goa - 30"
+            Assert.Empty(h.Click("btnLoad1"))
+            Assert.Equal({"CUSTOMER|Dr|Goa - 30", "CUSTOMER|Dr|Tamil nadu - 33"}, h.Cells("dgv1", "AccountGroup", "Type", "State").Take(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad2", Workbook))
+            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
+                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
+            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
+            Assert.Empty(h.Click("btnLoad2"))
+            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad", Workbook)
+            Assert.Equal({"Batchcode already exist;Skip this Item", "Batchcode already exist;Skip this Item", Done}, h.Click("btnExport"))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+            Assert.Equal({"1|A001|Paracetamol 500|2|TABLETS|15|12.5|10|2|3004|12|6|6|1|BOX|2|CIPLA|MNF|B001||STRIP|2|6.25|7.5",
+                          "2|A002|A002|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|BASIC|1|<NONE>|System|||BASIC|1|0|0",
+                          "3|" & LongCode.Substring(0, 50) & "|" & LongCode.Substring(0, 50) & "|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|BASIC|1|<NONE>|System|||BASIC|1|0|0",
+                          "4|A004|Dolo|2|TABLETS|7|6|5|1|<NONE>|0|0|0|0|BASIC|1|<NONE>|WS|W001|99|BASIC|1|6|7"},
+                         h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[SaleUnit],[CRatio],[SRate1],[MRP1] FROM [tblItemMaster] ORDER BY [ItemID]"))
+            Assert.Equal({"1|MNF|B001|1|10|12.5|15|L", "2|WS|W001|4|5|6|7|<NA>"}, h.Rows("SELECT [BatchId],[BatchType],[BatchCode],[ItemID],[PRate],[SRate],[MRP],[Size] FROM [tblBatch] ORDER BY [BatchId]"))
+            Assert.Equal({"2|TABLETS"}, h.Rows("SELECT [CategoryID],[Category] FROM [tblCategories] WHERE [CategoryID] > 1"))
+            Assert.Equal({"2|CIPLA"}, h.Rows("SELECT [MnfId],[Mnf] FROM [tblMnf] WHERE [MnfId] > 1"))
+            Assert.Equal({"2|3004|12|12|6|6|1"}, h.Rows("SELECT [HSNId],[HSNCode],[GSTPer],[IGSTPer],[CGSTPer],[SGSTPer],[CessPer] FROM [tblHSN] WHERE [HSNId] > 1"))
+            Assert.Equal({"2|SHOP"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
+            Assert.Equal({"2|L"}, h.Rows("SELECT [SizeId],[Size] FROM [tblSize] WHERE [SizeId] > 1"))
+            Assert.Equal({"1|1|MNF|B001|40|0|10|400|2|L|04/01/2026 00:00:00", "2|4|WS|W001|0|3|5|-15|1|<NA>|04/01/2026 00:00:00"},
+                         h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[PValue],[CostCenterId],[Size],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportItemsWithMMRPSkipsOnlyABatchCodeOfAnotherItem()
+        Using h As New Harness(Setup, Prefix)
+            h.Find(Of ComboBox)("cboCompany").SelectedIndex = 1
+            h.Load("btnLoad", Workbook)
+            Assert.Equal({"Batchcode assigned for another Item;Skip this Item", Done}, h.Click("btnExport"))
+            Assert.Equal({"A001|B001", "A002|", LongCode.Substring(0, 50) & "|", "A004|W001"}, h.Rows("SELECT [ItemCode],[BatchCode] FROM [tblItemMaster] ORDER BY [ItemID]"))
+            Assert.Equal({"1|40", "4|-3", "1|5"}, h.Rows("SELECT [ItemID],[QtyIN]-[QtyOut] FROM [tblStockHistory] ORDER BY [StockHisId]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BatchTypeForAllRowsDecidesTheBatchesWritten()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad", Workbook)
+            h.Find(Of NumericUpDown)("nudBT").Value = 2
+            Assert.Empty(h.Click("btnBTUpdateAll"))
+            Assert.All(h.Cells("dgv", "BarcodeType"), Sub(t) Assert.Equal("2", t))
+            h.Click("btnExport")
+            Assert.Equal({"WS|B001", "WS|W001"}, h.Rows("SELECT [BatchType],[BatchCode] FROM [tblBatch] ORDER BY [BatchId]"))
+            Assert.Equal({"A001|WS|B001|P1", "A004|WS|W001|99"}, h.Rows("SELECT [ItemCode],[BarCodeType],[BatchCode],[PLUNo] FROM [tblItemMaster] WHERE [BatchCode] <> '' ORDER BY [ItemID]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport2"))
+            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
+            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
+                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportLedgersWritesLedgersAndOpeningBalances()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            h.Click("btnExport2")
+            h.Load("btnLoad1", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport1"))
+            Assert.Equal(0, h.Grid("dgv1").Rows.Count)
+            Assert.Equal({"2|RAVI STORES|RAVI STORES|10|CUSTOMER|Dr|500|1|<NONE>|Kerala - 32|1",
+                          "3|KUMAR AGENCIES|KUMAR|11|SUPPLIER|Cr|250|2|NORTH|Tamil nadu - 33|2",
+                          "4|LOCAL DEBTOR|LOCAL DEBTOR|101|Sundry Debtors Kerala|Cr|0|1|<NONE>|Kerala - 32|1",
+                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0|1|<NONE>|Kerala - 32|1"},
+                         h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[AreaID],[Area],[State],[CostCenterIds] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
+            Assert.Equal({"2|NORTH"}, h.Rows("SELECT [AreaID],[Area] FROM [tblArea] WHERE [AreaID] > 1"))
+            Assert.Equal({"2|BRANCH"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
+            Assert.Equal({"1|1|Dr|2||500|2|1|04/01/2026 00:00:00", "2|2|Cr|1|500||2|1|04/01/2026 00:00:00",
+                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00"},
+                         h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[CostCenterId],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub
 End Class

@@ -1,13 +1,173 @@
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
     Private Const Setup As String = "TVRSETUP", Prefix As String = "TVR"
+    Private Shared ReadOnly Workbook As String = Harness.Fixture("003.xlsx")
+    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
+    Private Const Done As String = "Migration Completed"
+
+    <Fact>
+    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Messages)
+            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
+            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
+            Assert.Equal("DMT (RESTAURANT VAT) [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
+            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("TVRDEMO", Global.DataMigration.modGlobal.DatabaseName)
+
+            company.SelectedIndex = 1
+            Assert.Equal("DMT (RESTAURANT VAT) [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
+            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal("TVRTWO", Global.DataMigration.modGlobal.DatabaseName)
+        End Using
+    End Sub
 
     <Fact>
     Public Sub LoadItemsWithoutAPathAsksForTheFile()
         Using h As New Harness(Setup, Prefix)
             Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
+            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad", Workbook))
+            Dim rows As String() = h.Cells("dgv", "SlNo", "ItemCode", "ItemName", "Category", "PRate", "SRate", "VAT", "MNF", "SOH", "BarcodeType", "BatchCode")
+            Assert.Equal(6, rows.Length)
+            Assert.Equal("1|A001|Shawarma|FOOD|80|120|5|AL SAFA|20|1|B001", rows(0))
+            Assert.Equal("2|A002|A002|<NONE>|0|0|0|<NONE>|0|0|", rows(1))
+            Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
+        Using h As New Harness(Setup, Prefix)
+            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("003-items.tsv"))
+            Assert.Single(shown)
+            Assert.NotEqual("Select Data Migration XL file", shown(0))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadLedgersTakesTheSheetOrTheChosenGroupAndType()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad1", Workbook))
+            Dim rows As String() = h.Cells("dgv1", "LedgerName", "AliasName", "AccountGroup", "Type", "OpBalance", "TRN1", "Address", "MobileNo", "PhoneNo", "EmailId")
+            Assert.Equal(7, rows.Length)
+            Assert.Equal("Ravi Stores|Ravi Stores|CUSTOMER|Dr|500|32AAACR1234A1Z5123456|Main Road|9000000001|484 2345678|accounts.ravi.stores@example.in", rows(0))
+            Assert.Equal("Kumar Agencies|Kumar|SUPPLIER|Cr|250|||||", rows(1))
+            Assert.Equal("Last One|Last One|SUPPLIER|Cr|0|||||", rows(6))
+
+            h.Find(Of ComboBox)("cboAccountGroup").Text = "CUSTOMER"
+            h.Find(Of ComboBox)("cboDrCr").Text = "Dr"
+            Assert.Empty(h.Click("btnLoad1"))
+            Assert.All(h.Cells("dgv1", "AccountGroup", "Type"), Sub(r) Assert.Equal("CUSTOMER|Dr", r))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad2", Workbook))
+            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
+                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
+            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
+            Assert.Empty(h.Click("btnLoad2"))
+            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad", Workbook)
+            Assert.Equal({"Batchcode already Exist,skip this item", Done}, h.Click("btnExport"))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+            Dim code As String = LongCode.Substring(0, 50)
+            ' The second A001 row is refused by the item code's unique key.
+            Assert.Equal({"1|A001|Shawarma|2|FOOD|120|80|80|120|5|5|BASIC|2|AL SAFA|MNF|B001",
+                          "2|A002|A002|1|<NONE>|0|0|0|0|0|0|BASIC|1|<NONE>|Normal|",
+                          "3|" & code & "|" & code & "|1|<NONE>|0|0|0|0|0|0|BASIC|1|<NONE>|Normal|",
+                          "4|A004|Juice|3|DRINKS|30|20|20|30|5|5|BASIC|1|<NONE>|WS|W001"},
+                         h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[SRate],[CRate],[PRate],[MRP],[VAT],[PVAT],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode] FROM [tblItemMaster] ORDER BY [ItemID]"))
+            Assert.Equal({"1|MNF|B001|1|80|80|120|120", "2|WS|W001|4|20|20|30|30"}, h.Rows("SELECT [BatchId],[BatchType],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP] FROM [tblBatch] ORDER BY [BatchId]"))
+            Assert.Equal({"1|<NONE>", "2|FOOD", "3|DRINKS"}, h.Rows("SELECT [CategoryID],[Category] FROM [tblCategories] ORDER BY [CategoryID]"))
+            Assert.Equal({"1|<NONE>", "2|AL SAFA"}, h.Rows("SELECT [MnfId],[Mnf] FROM [tblMnf] ORDER BY [MnfId]"))
+            ' Only a positive stock is written: A004's -2 is not.
+            Assert.Equal({"1|1|MNF|B001|20|0|80|120|04/01/2026 00:00:00"}, h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[SRate],[VchDate] FROM [tblStockHistory]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport2"))
+            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
+            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
+                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportLedgersWritesLedgersAndOpeningBalances()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            h.Click("btnExport2")
+            h.Load("btnLoad1", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport1"))
+            Assert.Equal(0, h.Grid("dgv1").Rows.Count)
+            Assert.Equal({"2|RAVI STORES|RAVI STORES|10|CUSTOMER|Dr|500|32AAACR1234A1Z5123456|Kerala - 32",
+                          "3|KUMAR AGENCIES|KUMAR|11|SUPPLIER|Cr|250||Kerala - 32",
+                          "4|LOCAL DEBTOR|LOCAL DEBTOR|101|Sundry Debtors Kerala|Cr|0||Kerala - 32",
+                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0||Kerala - 32"},
+                         h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[TRN],[State] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
+            ' Each opening balance is posted against ledger 1, OPENING BALANCE.
+            Assert.Equal({"1|1|Dr|2||500|2|To Ravi Stores|04/01/2026 00:00:00", "2|2|Cr|1|500||2|Opening Balance|04/01/2026 00:00:00",
+                          "3|1|Dr|3|250||3|To Kumar Agencies|04/01/2026 00:00:00", "4|3|Cr|1||250|3|Opening Balance|04/01/2026 00:00:00"},
+                         h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[Particulars],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BatchTypeAndVatForAllRowsFillTheGrid()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad", Workbook)
+            h.Find(Of NumericUpDown)("nudBT").Value = 2
+            Assert.Empty(h.Click("btnBTUpdateAll"))
+            Assert.All(h.Cells("dgv", "BarcodeType"), Sub(t) Assert.Equal("2", t))
+
+            Dim vat As TextBox = h.Find(Of TextBox)("txtVAT")
+            vat.Text = "12.5"
+            Assert.Empty(h.Click("btnUpdateAll"))
+            Assert.All(h.Cells("dgv", "VAT"), Sub(v) Assert.Equal("12.5", v))
+            vat.Text = " "
+            h.Click("btnUpdateAll")
+            Assert.Equal("0", vat.Text)
+            Assert.All(h.Cells("dgv", "VAT"), Sub(v) Assert.Equal("0", v))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VatBoxTakesOnlyKeysThatKeepItNumeric()
+        Using h As New Harness(Setup, Prefix)
+            Dim vat As TextBox = h.Find(Of TextBox)("txtVAT")
+            vat.Text = "12"
+            Assert.Equal({False, False, True, True, False}, {"."c, "5"c, "a"c, "/"c, ChrW(8)}.Select(Function(k) h.KeyPress(vat, k)))
         End Using
     End Sub
 End Class

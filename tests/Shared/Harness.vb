@@ -65,12 +65,25 @@ Public NotInheritable Class Harness
         Return Find(Of DataGridView)(name)
     End Function
 
-    ''' <summary>Clicks a button and lets the form finish; returns the messages it showed.</summary>
+    ''' <summary>
+    ''' Opens the button's tab, clicks the button and lets the form finish; returns the messages it
+    ''' showed.
+    ''' </summary>
     Public Function Click(ByVal button As String) As List(Of String)
         Dim before As Integer = Messages.Count
-        Find(Of Button)(button).PerformClick()
+        Dim target As Button = Find(Of Button)(button)
+        Dim page As TabPage = TryCast(target.Parent, TabPage)
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+        target.PerformClick()
         Application.DoEvents()
         Return Messages.GetRange(before, Messages.Count - before)
+    End Function
+
+    ''' <summary>Types a key into a text box; True when the form refuses it.</summary>
+    Public Function KeyPress(ByVal box As TextBox, ByVal key As Char) As Boolean
+        Dim e As New KeyPressEventArgs(key)
+        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {e})
+        Return e.Handled
     End Function
 
     ''' <summary>Sets the path box and clicks a Load button.</summary>
@@ -79,16 +92,51 @@ Public NotInheritable Class Harness
         Return Click(button)
     End Function
 
-    ''' <summary>Reads the chosen company's database through the program's own connection class.</summary>
-    Public Function Rows(ByVal sql As String) As DataTable
-        Return New Global.DataMigration.clsdbConnect().GetDataTable(sql)
+    ''' <summary>
+    ''' Reads the chosen company's database through the program's own connection class: one
+    ''' "value|value|..." line per row.
+    ''' </summary>
+    Public Function Rows(ByVal sql As String) As String()
+        Return New Global.DataMigration.clsdbConnect().GetDataTable(sql).Rows.Cast(Of DataRow)().
+            Select(Function(r) Line(r.ItemArray)).ToArray()
+    End Function
+
+    ''' <summary>The grid's cells in the given columns: one "value|value|..." line per row.</summary>
+    Public Function Cells(ByVal grid As String, ByVal ParamArray columns As String()) As String()
+        Return Find(Of DataGridView)(grid).Rows.Cast(Of DataGridViewRow)().
+            Select(Function(r) Line(columns.Select(Function(c) r.Cells(c).Value))).ToArray()
+    End Function
+
+    Private Shared Function Line(ByVal values As IEnumerable(Of Object)) As String
+        Return String.Join("|", values.Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
+    End Function
+
+    ''' <summary>
+    ''' Chooses a file in the file dialog that btnBrowse opens, as a user would: types the name and
+    ''' clicks Open. Returns the dialog's filter.
+    ''' </summary>
+    Public Function Browse(ByVal file As String) As String
+        Choice = file
+        Click("btnBrowse")
+        Return Offered
+    End Function
+
+    Private Choice, Offered As String
+
+    Private Shared Function Field(ByVal owner As Object, ByVal type As Type, ByVal name As String) As Object
+        Return type.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(owner)
     End Function
 
     Private Sub Closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Closer.Tick
         For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If open.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(open.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(open)))
+                Messages.Add(CStr(Field(open, open.GetType(), "msgbox_text")))
                 open.Close()
+            ElseIf open.GetType().Name = "DialogForm" Then
+                Dim dialog As FileDialog = CType(Field(open, open.GetType(), "owner"), FileDialog)
+                Offered = dialog.Filter
+                CType(Field(dialog, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = Choice
+                CType(Field(dialog, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
             End If
         Next
     End Sub
