@@ -154,6 +154,18 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ExecuteIsSilentOnADuplicateKeyButShowsOtherErrors()
+        Using h As New Harness(Setup, Prefix)
+            Dim db As New Global.DataMigration.clsdbConnect()
+            Assert.Equal(0, db.Execute("INSERT INTO [tblUnit] ([UnitId],[Unit]) VALUES (1,'DUPLICATE')"))
+            Assert.Empty(h.Messages)
+            Assert.Equal(0, db.Execute("INSERT INTO [tblNoSuchTable] ([Id]) VALUES (1)"))
+            Assert.Single(h.Messages)
+            Assert.Equal(1, db.Execute("INSERT INTO [tblUnit] ([UnitId],[Unit]) VALUES (2,'BOX')"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportLedgersWritesLedgersAndOpeningBalances()
         Using h As New Harness(Setup, Prefix)
             h.Load("btnLoad2", Workbook)
