@@ -2,10 +2,11 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
-    Private Const Setup As String = "TPPSETUP", Prefix As String = "TPP"
-    Private Shared ReadOnly Workbook As String = Harness.Fixture("001.xlsx")
-    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
-    Private Const Done As String = "Migration Completed"
+    Inherits PartTests
+
+    Public Sub New()
+        MyBase.New("TPPSETUP", "TPP", "001")
+    End Sub
 
     <Fact>
     Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
@@ -25,22 +26,6 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub LoadItemsWithoutAPathAsksForTheFile()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
-            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
         Using h As New Harness(Setup, Prefix)
             Assert.Empty(h.Load("btnLoad", Workbook))
@@ -50,16 +35,6 @@ Public Class FormTests
             Assert.Equal("1|A001|Paracetamol 500|TABLETS|10|12.5|15|BOX|10|STRIP|3004|12|1|CIPLA|Paracetamol IP|B001|31/12/2027|40|SHOP", rows(0))
             Assert.Equal("2|A002|A002|<NONE>|0|0|0|NOS|1|NOS|<NONE>|0|0|<NONE>||||0|MAIN", rows(1))
             Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
-        Using h As New Harness(Setup, Prefix)
-            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("001-items.tsv"))
-            Assert.Single(shown)
-            Assert.NotEqual("Select Data Migration XL file", shown(0))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
         End Using
     End Sub
 
@@ -79,18 +54,6 @@ Public Class FormTests
             h.Find(Of ComboBox)("cboState").Text = "Goa - 30"
             Assert.Empty(h.Click("btnLoad1"))
             Assert.Equal({"CUSTOMER|Dr|Goa - 30", "CUSTOMER|Dr|Tamil nadu - 33"}, h.Cells("dgv1", "AccountGroup", "Type", "State").Take(2))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Empty(h.Load("btnLoad2", Workbook))
-            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
-                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
-            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
-            Assert.Empty(h.Click("btnLoad2"))
-            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
         End Using
     End Sub
 
@@ -119,17 +82,6 @@ Public Class FormTests
             ' Stock needs a batch code and an expiry date: A004 has none.
             Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/01/2026 00:00:00", "2|5|MB|B001|2|1|2|1|31/12/2027|04/01/2026 00:00:00"},
                          h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[PRate],[PValue],[CostCenterId],[ExpDate],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            h.Load("btnLoad2", Workbook)
-            Assert.Equal({Done}, h.Click("btnExport2"))
-            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
-            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
-                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
         End Using
     End Sub
 

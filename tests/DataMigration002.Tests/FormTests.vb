@@ -2,10 +2,11 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
-    Private Const Setup As String = "TPGSETUP", Prefix As String = "VALNOLIA"
-    Private Shared ReadOnly Workbook As String = Harness.Fixture("002.xlsx")
-    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
-    Private Const Done As String = "Migration Completed"
+    Inherits PartTests
+
+    Public Sub New()
+        MyBase.New("TPGSETUP", "VALNOLIA", "002")
+    End Sub
 
     <Fact>
     Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
@@ -27,22 +28,6 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub LoadItemsWithoutAPathAsksForTheFile()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
-            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
         Using h As New Harness(Setup, Prefix)
             Assert.Empty(h.Load("btnLoad", Workbook))
@@ -52,16 +37,6 @@ Public Class FormTests
             Assert.Equal("1|A001|Paracetamol 500|TABLETS|10|12.5|15|BOX|3004|12|1|CIPLA|40|1|B001|P1|SHOP|L|2|STRIP", rows(0))
             Assert.Equal("2|A002|A002|<NONE>|0|0|0|BASIC|<NONE>|0|0|<NONE>|0|0|||MAIN|<NA>|1|BASIC", rows(1))
             Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
-        Using h As New Harness(Setup, Prefix)
-            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("002-items.tsv"))
-            Assert.Single(shown)
-            Assert.NotEqual("Select Data Migration XL file", shown(0))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
         End Using
     End Sub
 
@@ -81,18 +56,6 @@ Public Class FormTests
             h.Find(Of ComboBox)("cboState").Text = "Goa - 30"
             Assert.Empty(h.Click("btnLoad1"))
             Assert.Equal({"CUSTOMER|Dr|Goa - 30", "CUSTOMER|Dr|Tamil nadu - 33"}, h.Cells("dgv1", "AccountGroup", "Type", "State").Take(2))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Empty(h.Load("btnLoad2", Workbook))
-            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
-                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
-            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
-            Assert.Empty(h.Click("btnLoad2"))
-            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
         End Using
     End Sub
 
@@ -139,17 +102,6 @@ Public Class FormTests
             h.Click("btnExport")
             Assert.Equal({"WS|B001", "WS|W001"}, h.Rows("SELECT [BatchType],[BatchCode] FROM [tblBatch] ORDER BY [BatchId]"))
             Assert.Equal({"A001|WS|B001|P1", "A004|WS|W001|99"}, h.Rows("SELECT [ItemCode],[BarCodeType],[BatchCode],[PLUNo] FROM [tblItemMaster] WHERE [BatchCode] <> '' ORDER BY [ItemID]"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            h.Load("btnLoad2", Workbook)
-            Assert.Equal({Done}, h.Click("btnExport2"))
-            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
-            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
-                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
         End Using
     End Sub
 

@@ -2,10 +2,11 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class FormTests
-    Private Const Setup As String = "TPVSETUP", Prefix As String = "TPV"
-    Private Shared ReadOnly Workbook As String = Harness.Fixture("005.xlsx")
-    Private Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
-    Private Const Done As String = "Migration Completed"
+    Inherits PartTests
+
+    Public Sub New()
+        MyBase.New("TPVSETUP", "TPV", "005")
+    End Sub
 
     <Fact>
     Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
@@ -25,22 +26,6 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub LoadItemsWithoutAPathAsksForTheFile()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
-            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub LoadItemsTakesTheSheetWithDefaultsAndWidths()
         Using h As New Harness(Setup, Prefix)
             Assert.Empty(h.Load("btnLoad", Workbook))
@@ -49,16 +34,6 @@ Public Class FormTests
             Assert.Equal("1|A001|Shawarma|FOOD|80|120|PLATE|5|AL SAFA|20|1|B001|P1|KITCHEN|2|HALF|Chicken", rows(0))
             Assert.Equal("2|A002|A002|<NONE>|0|0|BASIC|0|<NONE>|0|0|||MAIN|1|BASIC|", rows(1))
             Assert.Equal(LongCode.Substring(0, 50), h.Cells("dgv", "ItemCode")(2))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
-        Using h As New Harness(Setup, Prefix)
-            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture("005-items.tsv"))
-            Assert.Single(shown)
-            Assert.NotEqual("Select Data Migration XL file", shown(0))
-            Assert.Equal(0, h.Grid("dgv").Rows.Count)
         End Using
     End Sub
 
@@ -80,18 +55,6 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Empty(h.Load("btnLoad2", Workbook))
-            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
-                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
-            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
-            Assert.Empty(h.Click("btnLoad2"))
-            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
         Using h As New Harness(Setup, Prefix)
             h.Load("btnLoad", Workbook)
@@ -109,17 +72,6 @@ Public Class FormTests
             Assert.Equal({"1|MAIN", "2|KITCHEN"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] ORDER BY [CostCenterId]"))
             ' Only a positive stock is written: A004's -2 is not.
             Assert.Equal({"1|1|MNF|B001|20|0|80|1600|2|04/01/2026 00:00:00"}, h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[PValue],[CostCenterId],[VchDate] FROM [tblStockHistory]"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
-        Using h As New Harness(Setup, Prefix)
-            h.Load("btnLoad2", Workbook)
-            Assert.Equal({Done}, h.Click("btnExport2"))
-            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
-            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
-                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
         End Using
     End Sub
 

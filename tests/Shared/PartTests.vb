@@ -1,0 +1,64 @@
+' Shared by the five test projects (linked): the tests whose steps and results are the same in every
+' program. Each part's FormTests inherits them and names its databases and fixture workbook.
+Imports System.Windows.Forms
+Imports Xunit
+
+Public MustInherit Class PartTests
+    Protected ReadOnly Setup, Prefix, Workbook, Part As String
+    Protected Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
+    Protected Const Done As String = "Migration Completed"
+
+    Protected Sub New(ByVal setup As String, ByVal prefix As String, ByVal part As String)
+        Me.Setup = setup : Me.Prefix = prefix : Me.Part = part
+        Workbook = Harness.Fixture(part & ".xlsx")
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsWithoutAPathAsksForTheFile()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Equal({"Select Data Migration XL file"}, h.Load("btnLoad", ""))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrowsePutsTheChosenWorkbookInThePathBox()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Equal("XL Files|*.xls;*.xlsx", h.Browse(Workbook))
+            Assert.Equal(Workbook, h.Find(Of TextBox)("txtPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadItemsShowsAFileThatIsNotAWorkbook()
+        Using h As New Harness(Setup, Prefix)
+            Dim shown As List(Of String) = h.Load("btnLoad", Harness.Fixture(Part & "-items.tsv"))
+            Assert.Single(shown)
+            Assert.NotEqual("Select Data Migration XL file", shown(0))
+            Assert.Equal(0, h.Grid("dgv").Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Load("btnLoad2", Workbook))
+            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
+                         h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
+            h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
+            Assert.Empty(h.Click("btnLoad2"))
+            Assert.All(h.Cells("dgv2", "BaseGroup"), Sub(b) Assert.Equal("Fixed Asset", b))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportGroupsGivesIdsFrom101AndSkipsRowsWithoutABaseGroup()
+        Using h As New Harness(Setup, Prefix)
+            h.Load("btnLoad2", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport2"))
+            Assert.Equal(0, h.Grid("dgv2").Rows.Count)
+            Assert.Equal({"101|Sundry Debtors Kerala|Current Asset|True", "102|Office Expenses|Indirect Expense|True"},
+                         h.Rows("SELECT [AccountGroupID],[AccountGroup],[BaseGroup],[Active] FROM [tblAccountGroup] WHERE [AccountGroupID] > 100 ORDER BY [AccountGroupID]"))
+        End Using
+    End Sub
+End Class
