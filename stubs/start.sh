@@ -15,10 +15,10 @@ case "$part" in
   *) echo "unknown program: $part" >&2; exit 2 ;;
 esac
 cd "$(dirname "$0")/.."
-dotnet build -v q -nologo stubs/SqlServer/SqlServer.vbproj >/dev/null
-dotnet build -v q -nologo "${part}_DataMigration/src/DataMigration.vbproj" >/dev/null
-
 mkdir -p data
+for project in stubs/SqlServer/SqlServer.vbproj "${part}_DataMigration/src/DataMigration.vbproj"; do
+  dotnet build -v q -nologo "$project" > data/build.log || { cat data/build.log >&2; exit 1; }
+done
 if [ ! -f "data/$setup.db" ]; then
   sqlite3 "data/$setup.db" < db/setup.sql
   sqlite3 "data/$setup.db" "INSERT INTO tblCompany (CompanyID, CompanyCode, CompanyName) VALUES (1, 'DEMO', 'Demo Traders');"
@@ -28,7 +28,8 @@ if [ ! -f "data/${prefix}DEMO.db" ]; then
   sqlite3 "data/${prefix}DEMO.db" "INSERT INTO tblCompanyMaster (CompanyId, CompanyCode, CompanyName, FyStartDate, FyEndDate, BatchCode, MMRP, Expiry) VALUES (1, 'DEMO', 'Demo Traders', '2026-04-01', '2027-03-31', 1, 0, 1);"
 fi
 
-mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe > data/sqlserver.log 2>&1 &
+: > data/sqlserver.log
+mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe >> data/sqlserver.log 2>&1 &
 server=$!
 trap 'kill $server 2>/dev/null' EXIT
 until grep -q "stand-in on" data/sqlserver.log; do
