@@ -52,7 +52,7 @@ Public NotInheritable Class Harness
         End Using
     End Sub
 
-    ''' <summary>A fixture workbook under tests/fixtures.</summary>
+    ''' <summary>A fixture file under tests/fixtures.</summary>
     Public Shared Function Fixture(ByVal name As String) As String
         Return Path.Combine(Root, "tests", "fixtures", name)
     End Function
