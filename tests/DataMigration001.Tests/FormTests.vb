@@ -5,24 +5,7 @@ Public Class FormTests
     Inherits PartTests
 
     Public Sub New()
-        MyBase.New("TPPSETUP", "TPP", "001")
-    End Sub
-
-    <Fact>
-    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Empty(h.Messages)
-            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
-            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
-            Assert.Equal("DMT (PHARMACY) [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
-            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
-            Assert.Equal("TPPDEMO", Global.DataMigration.modGlobal.DatabaseName)
-
-            company.SelectedIndex = 1
-            Assert.Equal("DMT (PHARMACY) [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
-            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
-            Assert.Equal("TPPTWO", Global.DataMigration.modGlobal.DatabaseName)
-        End Using
+        MyBase.New("TPPSETUP", "TPP", "001", "PHARMACY")
     End Sub
 
     <Fact>

@@ -5,26 +5,12 @@ Public Class FormTests
     Inherits PartTests
 
     Public Sub New()
-        MyBase.New("TSGSETUP", "BRARIMEX", "004")
+        MyBase.New("TSGSETUP", "BRARIMEX", "004", "STANDARD")
     End Sub
 
-    <Fact>
-    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
-        Using h As New Harness(Setup, Prefix)
-            Assert.Empty(h.Messages)
-            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
-            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
-            Assert.Equal("DMT (STANDARD) [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
-            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
-            Assert.Equal("BRARIMEXDEMO", Global.DataMigration.modGlobal.DatabaseName)
-            Assert.Equal({True, False, True}, {"chkBatchCode", "chkMMRP", "chkExpiry"}.Select(Function(c) h.Find(Of CheckBox)(c).Checked))
-
-            company.SelectedIndex = 1
-            Assert.Equal("DMT (STANDARD) [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
-            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
-            Assert.Equal("BRARIMEXTWO", Global.DataMigration.modGlobal.DatabaseName)
-            Assert.Equal({False, True, False}, {"chkBatchCode", "chkMMRP", "chkExpiry"}.Select(Function(c) h.Find(Of CheckBox)(c).Checked))
-        End Using
+    ''' <summary>The company's BatchCode, MMRP and Expiry bits tick the three boxes.</summary>
+    Protected Overrides Sub AssertCompanyFlags(ByVal h As Harness, ByVal expected As Boolean())
+        Assert.Equal(expected, {"chkBatchCode", "chkMMRP", "chkExpiry"}.Select(Function(c) h.Find(Of CheckBox)(c).Checked))
     End Sub
 
     <Fact>

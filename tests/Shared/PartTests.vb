@@ -4,13 +4,36 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public MustInherit Class PartTests
-    Protected ReadOnly Setup, Prefix, Workbook, Part As String
+    Protected ReadOnly Setup, Prefix, Workbook, Part, Program As String
     Protected Const LongCode As String = "LONGCODE-0123456789-0123456789-0123456789-0123456789-0123456789"
     Protected Const Done As String = "Migration Completed"
 
-    Protected Sub New(ByVal setup As String, ByVal prefix As String, ByVal part As String)
-        Me.Setup = setup : Me.Prefix = prefix : Me.Part = part
+    Protected Sub New(ByVal setup As String, ByVal prefix As String, ByVal part As String, ByVal program As String)
+        Me.Setup = setup : Me.Prefix = prefix : Me.Part = part : Me.Program = program
         Workbook = Harness.Fixture(part & ".xlsx")
+    End Sub
+
+    ' The company's flags on the form, in the parts that show them (002 and 004).
+    Protected Overridable Sub AssertCompanyFlags(ByVal h As Harness, ByVal expected As Boolean())
+    End Sub
+
+    <Fact>
+    Public Sub StartShowsTheFirstCompanyAndFollowsTheChoice()
+        Using h As New Harness(Setup, Prefix)
+            Assert.Empty(h.Messages)
+            Dim company As ComboBox = h.Find(Of ComboBox)("cboCompany")
+            Assert.Equal({"DEMO", "TWO"}, company.Items.Cast(Of String)())
+            Assert.Equal("DMT (" & Program & ") [Demo Traders] From [01-Apr-2026] To [31-Mar-2027]", h.Form.Text)
+            Assert.Equal(#4/1/2026#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal(Prefix & "DEMO", Global.DataMigration.modGlobal.DatabaseName)
+            AssertCompanyFlags(h, {True, False, True})
+
+            company.SelectedIndex = 1
+            Assert.Equal("DMT (" & Program & ") [Second Traders] From [01-Apr-2025] To [31-Mar-2026]", h.Form.Text)
+            Assert.Equal(#4/1/2025#, h.Find(Of DateTimePicker)("dtpDate").Value)
+            Assert.Equal(Prefix & "TWO", Global.DataMigration.modGlobal.DatabaseName)
+            AssertCompanyFlags(h, {False, True, False})
+        End Using
     End Sub
 
     <Fact>
