@@ -1,4 +1,5 @@
 -- Company database (prefix + company code): every table and column that the five programs name.
+-- Text that the programs look up or keep unique ignores case (COLLATE NOCASE), as SQL Server's default collation does.
 CREATE TABLE tblCompanyMaster (
     CompanyId INT NOT NULL PRIMARY KEY,
     CompanyCode NVARCHAR(20),
@@ -12,7 +13,7 @@ CREATE TABLE tblCompanyMaster (
 
 CREATE TABLE tblCategories (
     CategoryID INT NOT NULL PRIMARY KEY,
-    Category NVARCHAR(50),
+    Category NVARCHAR(50) COLLATE NOCASE,
     Description NVARCHAR(200),
     Active BIT,
     ParentID INT,
@@ -23,14 +24,14 @@ CREATE TABLE tblCategories (
 
 CREATE TABLE tblMnf (
     MnfId INT NOT NULL PRIMARY KEY,
-    Mnf NVARCHAR(50),
+    Mnf NVARCHAR(50) COLLATE NOCASE,
     Description NVARCHAR(200),
     Active BIT
 );
 
 CREATE TABLE tblHSN (
     HSNId INT NOT NULL PRIMARY KEY,
-    HSNCode NVARCHAR(10),
+    HSNCode NVARCHAR(10) COLLATE NOCASE,
     GSTPer FLOAT,
     IGSTPer FLOAT,
     SGSTPer FLOAT,
@@ -44,32 +45,32 @@ CREATE TABLE tblHSN (
 
 CREATE TABLE tblCostCenter (
     CostCenterId INT NOT NULL PRIMARY KEY,
-    CostCenter NVARCHAR(50),
+    CostCenter NVARCHAR(50) COLLATE NOCASE,
     Description NVARCHAR(200),
     Active BIT
 );
 
 CREATE TABLE tblUnit (
     UnitId INT NOT NULL PRIMARY KEY,
-    Unit NVARCHAR(50)
+    Unit NVARCHAR(50) COLLATE NOCASE
 );
 
 CREATE TABLE tblSize (
     SizeId INT NOT NULL PRIMARY KEY,
-    Size NVARCHAR(20),
+    Size NVARCHAR(20) COLLATE NOCASE,
     Active BIT
 );
 
 CREATE TABLE tblArea (
     AreaID INT NOT NULL PRIMARY KEY,
-    Area NVARCHAR(50),
+    Area NVARCHAR(50) COLLATE NOCASE,
     Description NVARCHAR(200),
     Active BIT
 );
 
 CREATE TABLE tblItemMaster (
     ItemID INT NOT NULL PRIMARY KEY,
-    ItemCode NVARCHAR(50) NOT NULL UNIQUE,
+    ItemCode NVARCHAR(50) COLLATE NOCASE NOT NULL UNIQUE,
     ItemName NVARCHAR(100),
     CategoryID INT,
     Category NVARCHAR(50),
@@ -113,9 +114,9 @@ CREATE TABLE tblItemMaster (
 
 CREATE TABLE tblBatch (
     BatchId INT NOT NULL PRIMARY KEY,
-    BatchType NVARCHAR(10),
+    BatchType NVARCHAR(10) COLLATE NOCASE,
     AN INT,
-    BatchCode NVARCHAR(30),
+    BatchCode NVARCHAR(30) COLLATE NOCASE,
     ItemID INT,
     PRate FLOAT,
     CRate FLOAT,
@@ -158,14 +159,14 @@ CREATE TABLE tblStockHistory (
 
 CREATE TABLE tblAccountGroup (
     AccountGroupID INT NOT NULL PRIMARY KEY,
-    AccountGroup NVARCHAR(50) NOT NULL UNIQUE,
+    AccountGroup NVARCHAR(50) COLLATE NOCASE NOT NULL UNIQUE,
     BaseGroup NVARCHAR(50),
     Active BIT
 );
 
 CREATE TABLE tblLedger (
     LedgerID INT NOT NULL PRIMARY KEY,
-    LedgerName NVARCHAR(50) NOT NULL UNIQUE,
+    LedgerName NVARCHAR(50) COLLATE NOCASE NOT NULL UNIQUE,
     AliasName NVARCHAR(100),
     AccountGroupID INT,
     AccountGroup NVARCHAR(50),

@@ -27,7 +27,7 @@ Public Class FormTests
             Dim columns As String() = {"LedgerName", "AliasName", "AccountGroup", "Type", "OpBalance", "State", "GSTIN", "Address", "MobileNo", "PhoneNo", "EmailId", "LCostCenter", "Area"}
             Assert.Empty(h.Load("btnLoad1", Workbook))
             Dim rows As String() = h.Cells("dgv1", columns)
-            Assert.Equal(7, rows.Length)
+            Assert.Equal(8, rows.Length)
             Assert.Equal("Ravi Stores|Ravi Stores|CUSTOMER|Dr|500|Kerala - 32|32AAACR1234A1Z5|Main Road|9000000001|484 2345678|accounts.ravi.stores@example.i|MAIN|<NONE>", rows(0))
             Assert.Equal("Kumar Agencies|Kumar|SUPPLIER|Cr|250|Tamil nadu - 33||||||BRANCH|NORTH", rows(1))
             Assert.Equal("Last One|Last One|SUPPLIER|Cr|0|Kerala - 32||||||MAIN|<NONE>", rows(6))
@@ -47,10 +47,11 @@ Public Class FormTests
             Assert.Equal({Done}, h.Click("btnExport"))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
             Dim code As String = LongCode.Substring(0, 50)
+            ' A004's category Tablets is found as TABLETS: case is ignored.
             Assert.Equal({"1|A001|Paracetamol 500|2|TABLETS|15|12.5|10|2|3004|12|6|6|1|BOX|2|CIPLA|STRIP|10|Paracetamol IP",
                           "2|A002|A002|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
                           "3|" & code & "|" & code & "|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
-                          "4|A004|Dolo|2|TABLETS|7|6|5|1|<NONE>|0|0|0|0|BOX|1|<NONE>|BOX|1|",
+                          "4|A004|Dolo|2|Tablets|7|6|5|1|<NONE>|0|0|0|0|BOX|1|<NONE>|BOX|1|",
                           "5|A005|Other|1|<NONE>|1|1|1|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|"},
                          h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[Unit],[MnfID],[Mnf],[SaleUnit],[CRatio],[Composition] FROM [tblItemMaster] ORDER BY [ItemID]"))
             ' B001 belongs to A001, so A005 gets no batch row of its own.
@@ -76,15 +77,18 @@ Public Class FormTests
             h.Load("btnLoad1", Workbook)
             Assert.Equal({Done}, h.Click("btnExport1"))
             Assert.Equal(0, h.Grid("dgv1").Rows.Count)
+            ' Customer differs from group CUSTOMER only in case, which SQL Server ignores.
             Assert.Equal({"2|RAVI STORES|RAVI STORES|10|CUSTOMER|Dr|500|1|<NONE>|Kerala - 32|1",
                           "3|KUMAR AGENCIES|KUMAR|11|SUPPLIER|Cr|250|2|NORTH|Tamil nadu - 33|2",
                           "4|LOCAL DEBTOR|LOCAL DEBTOR|101|Sundry Debtors Kerala|Cr|0|1|<NONE>|Kerala - 32|1",
-                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0|1|<NONE>|Kerala - 32|1"},
+                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0|1|<NONE>|Kerala - 32|1",
+                          "6|LOWER CASE BUYER|LOWER CASE BUYER|10|Customer|Dr|150|1|<NONE>|Kerala - 32|1"},
                          h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[AreaID],[Area],[State],[CostCenterIds] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
             Assert.Equal({"2|NORTH"}, h.Rows("SELECT [AreaID],[Area] FROM [tblArea] WHERE [AreaID] > 1"))
             Assert.Equal({"2|BRANCH"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
             Assert.Equal({"1|1|Dr|2||500|2|1|04/01/2026 00:00:00", "2|2|Cr|1|500||2|1|04/01/2026 00:00:00",
-                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00"},
+                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00",
+                          "5|1|Dr|6||150|6|1|04/01/2026 00:00:00", "6|6|Cr|1|150||6|1|04/01/2026 00:00:00"},
                          h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[CostCenterId],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub

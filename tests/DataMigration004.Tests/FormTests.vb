@@ -30,7 +30,7 @@ Public Class FormTests
         Using h As New Harness(Setup, Prefix)
             Assert.Empty(h.Load("btnLoad1", Workbook))
             Dim rows As String() = h.Cells("dgv1", "LedgerName", "AliasName", "AccountGroup", "Type", "OpBalance", "GSTIN", "Address", "MobileNo", "PhoneNo", "EmailId")
-            Assert.Equal(7, rows.Length)
+            Assert.Equal(8, rows.Length)
             Assert.Equal("Ravi Stores|Ravi Stores|CUSTOMER|Dr|500|32AAACR1234A1Z512345|Main Road|9000000001|484 2345678|accounts.ravi.stores@example.i", rows(0))
             Assert.Equal("Kumar Agencies|Kumar|SUPPLIER|Cr|250|||||", rows(1))
             Assert.Equal("Last One|Last One|SUPPLIER|Cr|0|||||", rows(6))
@@ -49,10 +49,11 @@ Public Class FormTests
             Assert.Equal({"Batchcode already exist;Skip this Item", "Batchcode already exist;Skip this Item", Done}, h.Click("btnExport"))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
             Dim code As String = LongCode.Substring(0, 50)
+            ' A004's category Tablets is found as TABLETS: case is ignored.
             Assert.Equal({"1|A001|Paracetamol 500|2|TABLETS|15|12.5|10|BOX|2|3004|18|9|9|1|2|CIPLA|MNF|B001||Pain relief",
                           "2|A002|A002|1|<NONE>|0|0|0|BASIC|1|<NONE>|0|0|0|0|1|<NONE>|Normal|||",
                           "3|" & code & "|" & code & "|1|<NONE>|0|0|0|BASIC|1|<NONE>|0|0|0|0|1|<NONE>|Normal|||",
-                          "4|A004|Dolo|2|TABLETS|7|6|5|BASIC|1|<NONE>|0|0|0|0|1|<NONE>|WS|W001|99|"},
+                          "4|A004|Dolo|2|Tablets|7|6|5|BASIC|1|<NONE>|0|0|0|0|1|<NONE>|WS|W001|99|"},
                          h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[PRate],[Unit],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[Description] FROM [tblItemMaster] ORDER BY [ItemID]"))
             Assert.Equal({"1|MNF|B001|1|10|12.5|15|A001|Paracetamol 500", "2|WS|W001|4|5|6|7|A004|Dolo"},
                          h.Rows("SELECT [BatchId],[BatchType],[BatchCode],[ItemID],[PRate],[SRate],[MRP],[ItemCode],[ItemName] FROM [tblBatch] ORDER BY [BatchId]"))
@@ -84,14 +85,17 @@ Public Class FormTests
             h.Load("btnLoad1", Workbook)
             Assert.Equal({Done}, h.Click("btnExport1"))
             Assert.Equal(0, h.Grid("dgv1").Rows.Count)
+            ' Customer differs from group CUSTOMER only in case, which SQL Server ignores.
             Assert.Equal({"2|RAVI STORES|RAVI STORES|10|CUSTOMER|Dr|500|32AAACR1234A1Z512345|Kerala - 32",
                           "3|KUMAR AGENCIES|KUMAR|11|SUPPLIER|Cr|250||Kerala - 32",
                           "4|LOCAL DEBTOR|LOCAL DEBTOR|101|Sundry Debtors Kerala|Cr|0||Kerala - 32",
-                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0||Kerala - 32"},
+                          "5|LAST ONE|LAST ONE|11|SUPPLIER|Cr|0||Kerala - 32",
+                          "6|LOWER CASE BUYER|LOWER CASE BUYER|10|Customer|Dr|150||Kerala - 32"},
                          h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[GSTIN],[State] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
             ' Each opening balance is posted against ledger 1.
             Assert.Equal({"1|1|Dr|2||500|2|To Ravi Stores|04/01/2026 00:00:00", "2|2|Cr|1|500||2|Opening Balance|04/01/2026 00:00:00",
-                          "3|1|Dr|3|250||3|To Kumar Agencies|04/01/2026 00:00:00", "4|3|Cr|1||250|3|Opening Balance|04/01/2026 00:00:00"},
+                          "3|1|Dr|3|250||3|To Kumar Agencies|04/01/2026 00:00:00", "4|3|Cr|1||250|3|Opening Balance|04/01/2026 00:00:00",
+                          "5|1|Dr|6||150|6|To Lower Case Buyer|04/01/2026 00:00:00", "6|6|Cr|1|150||6|Opening Balance|04/01/2026 00:00:00"},
                          h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[Particulars],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub
