@@ -112,8 +112,8 @@ Public NotInheritable Class Harness
     End Function
 
     ''' <summary>
-    ''' Chooses a file in the file dialog that btnBrowse opens, as a user would: types the name and
-    ''' clicks Open. Returns the dialog's filter.
+    ''' Chooses a file in the file dialog that btnBrowse opens, as a user would: types its folder and
+    ''' clicks Open, then types the name and clicks Open. Returns the dialog's filter.
     ''' </summary>
     Public Function Browse(ByVal file As String) As String
         Choice = file
@@ -135,8 +135,11 @@ Public NotInheritable Class Harness
             ElseIf open.GetType().Name = "DialogForm" Then
                 Dim dialog As FileDialog = CType(Field(open, open.GetType(), "owner"), FileDialog)
                 Offered = dialog.Filter
-                CType(Field(dialog, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = Choice
-                CType(Field(dialog, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
+                ' The folder first, so that the dialog is in one that exists, whichever it started in.
+                For Each name As String In {Path.GetDirectoryName(Choice), Choice}
+                    CType(Field(dialog, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = name
+                    CType(Field(dialog, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
+                Next
             End If
         Next
     End Sub
