@@ -90,9 +90,9 @@ Public Class DataMigration
                 lblStatus.Text = iCount.ToString + "/" + iRCount.ToString
                 ' A row counts only if column 1 holds a value. Blank rows add nothing to the grid.
                 If xlRange.Cells(iCount, 1).Value2 Is Nothing = False Then
-                    dgv.Rows.Add()
+                    Dim iRow As Integer = dgv.Rows.Add()
                     ' The serial number shown is the spreadsheet row number minus one.
-                    dgv.Rows(iCount - 2).Cells("SlNo").Value = (iCount - 1)
+                    dgv.Rows(iRow).Cells("SlNo").Value = (iCount - 1)
                     Dim strItemCode As String = xlRange.Cells(iCount, ICo).Value2.ToString()
                     ' Padding before Substring keeps short values from throwing while still
                     ' capping length. "ABC" padded to 50 and trimmed is "ABC"; a 60-character code
@@ -100,81 +100,81 @@ Public Class DataMigration
                     ' widths.
                     strItemCode = strItemCode.PadRight(50)
                     strItemCode = strItemCode.Substring(0, 50)
-                    dgv.Rows(iCount - 2).Cells("ItemCode").Value = strItemCode.Trim
+                    dgv.Rows(iRow).Cells("ItemCode").Value = strItemCode.Trim
                     If xlRange.Cells(iCount, INa).Value2 Is Nothing = False Then
                         Dim strItemName As String = xlRange.Cells(iCount, INa).Value2.ToString()
                         strItemName = strItemName.PadRight(100)
                         strItemName = strItemName.Substring(0, 100)
-                        dgv.Rows(iCount - 2).Cells("ItemName").Value = strItemName.Trim
+                        dgv.Rows(iRow).Cells("ItemName").Value = strItemName.Trim
                     Else
                         ' With no item name, the item code is used as the name.
-                        dgv.Rows(iCount - 2).Cells("ItemName").Value = dgv.Rows(iCount - 2).Cells("ItemCode").Value
+                        dgv.Rows(iRow).Cells("ItemName").Value = dgv.Rows(iRow).Cells("ItemCode").Value
                     End If
                     If xlRange.Cells(iCount, Cat).Value2 Is Nothing = False Then
                         Dim strCategory As String = xlRange.Cells(iCount, Cat).Value2.ToString()
                         strCategory = strCategory.PadRight(50)
                         strCategory = strCategory.Substring(0, 50)
-                        dgv.Rows(iCount - 2).Cells("Category").Value = strCategory.Trim
+                        dgv.Rows(iRow).Cells("Category").Value = strCategory.Trim
                     Else
-                        dgv.Rows(iCount - 2).Cells("Category").Value = "<NONE>"
+                        dgv.Rows(iRow).Cells("Category").Value = "<NONE>"
                     End If
                     If xlRange.Cells(iCount, PRat).Value2 Is Nothing = False Then
                         ' Rates are kept as text and parsed with Val on export, so "12abc" becomes
                         ' 12 and pure text becomes 0.
-                        dgv.Rows(iCount - 2).Cells("PRate").Value = xlRange.Cells(iCount, PRat).Value2.ToString()
+                        dgv.Rows(iRow).Cells("PRate").Value = xlRange.Cells(iCount, PRat).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("PRate").Value = 0
+                        dgv.Rows(iRow).Cells("PRate").Value = 0
                     End If
                     If xlRange.Cells(iCount, SRat).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("SRate").Value = xlRange.Cells(iCount, SRat).Value2.ToString()
+                        dgv.Rows(iRow).Cells("SRate").Value = xlRange.Cells(iCount, SRat).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("SRate").Value = 0
+                        dgv.Rows(iRow).Cells("SRate").Value = 0
                     End If
                     If xlRange.Cells(iCount, MRP1).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("MRP").Value = xlRange.Cells(iCount, MRP1).Value2.ToString()
+                        dgv.Rows(iRow).Cells("MRP").Value = xlRange.Cells(iCount, MRP1).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("MRP").Value = 0
+                        dgv.Rows(iRow).Cells("MRP").Value = 0
                     End If
                     If xlRange.Cells(iCount, Unt).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("Unit").Value = xlRange.Cells(iCount, Unt).Value2.ToString()
+                        dgv.Rows(iRow).Cells("Unit").Value = xlRange.Cells(iCount, Unt).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("Unit").Value = "NOS"
+                        dgv.Rows(iRow).Cells("Unit").Value = "NOS"
                     End If
                     If xlRange.Cells(iCount, CRat).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("CRatio").Value = xlRange.Cells(iCount, CRat).Value2.ToString()
+                        dgv.Rows(iRow).Cells("CRatio").Value = xlRange.Cells(iCount, CRat).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("CRatio").Value = "1"
+                        dgv.Rows(iRow).Cells("CRatio").Value = "1"
                     End If
                     If xlRange.Cells(iCount, SUnt).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("SaleUnit").Value = xlRange.Cells(iCount, SUnt).Value2.ToString()
+                        dgv.Rows(iRow).Cells("SaleUnit").Value = xlRange.Cells(iCount, SUnt).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("SaleUnit").Value = "NOS"
+                        dgv.Rows(iRow).Cells("SaleUnit").Value = "NOS"
                     End If
                     If xlRange.Cells(iCount, HSN).Value2 Is Nothing = False Then
                         Dim strHSN As String = xlRange.Cells(iCount, HSN).Value2.ToString()
                         strHSN = strHSN.PadRight(10)
                         strHSN = strHSN.Substring(0, 10)
-                        dgv.Rows(iCount - 2).Cells("HSNCode").Value = strHSN.Trim
+                        dgv.Rows(iRow).Cells("HSNCode").Value = strHSN.Trim
                     Else
-                        dgv.Rows(iCount - 2).Cells("HSNCode").Value = "<NONE>"
+                        dgv.Rows(iRow).Cells("HSNCode").Value = "<NONE>"
                     End If
                     If xlRange.Cells(iCount, GPer).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("GST").Value = xlRange.Cells(iCount, GPer).Value2.ToString()
+                        dgv.Rows(iRow).Cells("GST").Value = xlRange.Cells(iCount, GPer).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("GST").Value = "0"
+                        dgv.Rows(iRow).Cells("GST").Value = "0"
                     End If
                     If xlRange.Cells(iCount, Ces).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("Cess").Value = xlRange.Cells(iCount, Ces).Value2.ToString()
+                        dgv.Rows(iRow).Cells("Cess").Value = xlRange.Cells(iCount, Ces).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("Cess").Value = "0"
+                        dgv.Rows(iRow).Cells("Cess").Value = "0"
                     End If
                     If xlRange.Cells(iCount, Mnf1).Value2 Is Nothing = False Then
                         Dim strMNF As String = xlRange.Cells(iCount, Mnf1).Value2.ToString()
                         strMNF = strMNF.PadRight(50)
                         strMNF = strMNF.Substring(0, 50)
-                        dgv.Rows(iCount - 2).Cells("MNF").Value = strMNF.Trim
+                        dgv.Rows(iRow).Cells("MNF").Value = strMNF.Trim
                     Else
-                        dgv.Rows(iCount - 2).Cells("MNF").Value = "<NONE>"
+                        dgv.Rows(iRow).Cells("MNF").Value = "<NONE>"
                     End If
                     If xlRange.Cells(iCount, Com).Value2 Is Nothing = False Then
                         Dim strCom As String = xlRange.Cells(iCount, Com).Value2.ToString()
@@ -182,13 +182,13 @@ Public Class DataMigration
                         strCom = strCom.Substring(0, 50)
                         ' Composition, batch code and expiry have no default. A blank cell leaves
                         ' the grid value Nothing.
-                        dgv.Rows(iCount - 2).Cells("Composition").Value = strCom.Trim
+                        dgv.Rows(iRow).Cells("Composition").Value = strCom.Trim
                     End If
                     If xlRange.Cells(iCount, BCo).Value2 Is Nothing = False Then
                         Dim strBC As String = xlRange.Cells(iCount, BCo).Value2.ToString()
                         strBC = strBC.PadRight(30)
                         strBC = strBC.Substring(0, 30)
-                        dgv.Rows(iCount - 2).Cells("BatchCode").Value = strBC.Trim
+                        dgv.Rows(iRow).Cells("BatchCode").Value = strBC.Trim
                     End If
                     If xlRange.Cells(iCount, EXD).Value2 Is Nothing = False Then
                         ' Value2 returns a date cell as its serial number, not as a date. The
@@ -197,20 +197,20 @@ Public Class DataMigration
                         Dim strED As String = xlRange.Cells(iCount, EXD).Value2.ToString()
                         strED = strED.PadRight(20)
                         strED = strED.Substring(0, 20)
-                        dgv.Rows(iCount - 2).Cells("ExpDate").Value = strED.Trim
+                        dgv.Rows(iRow).Cells("ExpDate").Value = strED.Trim
                     End If
                     If xlRange.Cells(iCount, SOH1).Value2 Is Nothing = False Then
-                        dgv.Rows(iCount - 2).Cells("SOH").Value = xlRange.Cells(iCount, SOH1).Value2.ToString()
+                        dgv.Rows(iRow).Cells("SOH").Value = xlRange.Cells(iCount, SOH1).Value2.ToString()
                     Else
-                        dgv.Rows(iCount - 2).Cells("SOH").Value = 0
+                        dgv.Rows(iRow).Cells("SOH").Value = 0
                     End If
                     If xlRange.Cells(iCount, COC).Value2 Is Nothing = False Then
                         Dim strCC As String = xlRange.Cells(iCount, COC).Value2.ToString()
                         strCC = strCC.PadRight(50)
                         strCC = strCC.Substring(0, 50)
-                        dgv.Rows(iCount - 2).Cells("CostCenter").Value = strCC.Trim
+                        dgv.Rows(iRow).Cells("CostCenter").Value = strCC.Trim
                     Else
-                        dgv.Rows(iCount - 2).Cells("CostCenter").Value = "MAIN"
+                        dgv.Rows(iRow).Cells("CostCenter").Value = "MAIN"
                     End If
                 End If
             Next
@@ -442,19 +442,19 @@ Public Class DataMigration
             End If
             pb.Value += 1
             If xlRange.Cells(iCount, 1).Value2 Is Nothing = False Then
-                dgv1.Rows.Add()
-                dgv1.Rows(iCount - 2).Cells("SlNo1").Value = iCount - 1
+                Dim iRow As Integer = dgv1.Rows.Add()
+                dgv1.Rows(iRow).Cells("SlNo1").Value = iCount - 1
                 Dim strLN As String = xlRange.Cells(iCount, LNa).Value2.ToString()
                 strLN = strLN.PadRight(50)
                 strLN = strLN.Substring(0, 50)
-                dgv1.Rows(iCount - 2).Cells("LedgerName").Value = strLN.Trim
+                dgv1.Rows(iRow).Cells("LedgerName").Value = strLN.Trim
                 If xlRange.Cells(iCount, ANa).Value2 Is Nothing = False Then
                     Dim strAN As String = xlRange.Cells(iCount, ANa).Value2.ToString()
                     strAN = strAN.PadRight(100)
                     strAN = strAN.Substring(0, 100)
-                    dgv1.Rows(iCount - 2).Cells("AliasName").Value = strAN.Trim
+                    dgv1.Rows(iRow).Cells("AliasName").Value = strAN.Trim
                 Else
-                    dgv1.Rows(iCount - 2).Cells("AliasName").Value = dgv1.Rows(iCount - 2).Cells("LedgerName").Value
+                    dgv1.Rows(iRow).Cells("AliasName").Value = dgv1.Rows(iRow).Cells("LedgerName").Value
                 End If
                 ' "<NA>" means read the group from the sheet. Any other choice is written to every
                 ' row. A blank cell with "<NA>" leaves the group unset.
@@ -463,26 +463,26 @@ Public Class DataMigration
                         Dim strAG As String = xlRange.Cells(iCount, AGr).Value2.ToString()
                         strAG = strAG.PadRight(50)
                         strAG = strAG.Substring(0, 50)
-                        dgv1.Rows(iCount - 2).Cells("AccountGroup").Value = strAG.Trim
+                        dgv1.Rows(iRow).Cells("AccountGroup").Value = strAG.Trim
                     End If
                 Else
-                    dgv1.Rows(iCount - 2).Cells("AccountGroup").Value = cboAccountGroup.Text
+                    dgv1.Rows(iRow).Cells("AccountGroup").Value = cboAccountGroup.Text
                 End If
                 ' Type falls back to "Cr" when the cell is blank. A combo choice other than "<NA>"
                 ' replaces the sheet value.
                 If cboDrCr.Text = "<NA>" Then
                     If xlRange.Cells(iCount, Tpe).Value2 Is Nothing = False Then
-                        dgv1.Rows(iCount - 2).Cells("Type").Value = xlRange.Cells(iCount, Tpe).Value2.ToString()
+                        dgv1.Rows(iRow).Cells("Type").Value = xlRange.Cells(iCount, Tpe).Value2.ToString()
                     Else
-                        dgv1.Rows(iCount - 2).Cells("Type").Value = "Cr"
+                        dgv1.Rows(iRow).Cells("Type").Value = "Cr"
                     End If
                 Else
-                    dgv1.Rows(iCount - 2).Cells("Type").Value = cboDrCr.Text
+                    dgv1.Rows(iRow).Cells("Type").Value = cboDrCr.Text
                 End If
                 If xlRange.Cells(iCount, OPB).Value2 Is Nothing = False Then
-                    dgv1.Rows(iCount - 2).Cells("OpBalance").Value = xlRange.Cells(iCount, OPB).Value2.ToString()
+                    dgv1.Rows(iRow).Cells("OpBalance").Value = xlRange.Cells(iCount, OPB).Value2.ToString()
                 Else
-                    dgv1.Rows(iCount - 2).Cells("OpBalance").Value = 0
+                    dgv1.Rows(iRow).Cells("OpBalance").Value = 0
                 End If
                 ' The sheet value comes first, then the combo, then "Kerala - 32". Here the combo
                 ' does not override a filled cell, unlike account group and type.
@@ -490,61 +490,61 @@ Public Class DataMigration
                     Dim strState As String = xlRange.Cells(iCount, Sta).Value2.ToString()
                     strState = strState.PadRight(30)
                     strState = strState.Substring(0, 30)
-                    dgv1.Rows(iCount - 2).Cells("State").Value = strState.Trim
+                    dgv1.Rows(iRow).Cells("State").Value = strState.Trim
                 Else
                     If cboState.Text = "<NA>" Then
-                        dgv1.Rows(iCount - 2).Cells("State").Value = "Kerala - 32"
+                        dgv1.Rows(iRow).Cells("State").Value = "Kerala - 32"
                     Else
-                        dgv1.Rows(iCount - 2).Cells("State").Value = cboState.Text
+                        dgv1.Rows(iRow).Cells("State").Value = cboState.Text
                     End If
                 End If
                 If xlRange.Cells(iCount, TRN).Value2 Is Nothing = False Then
                     Dim strGSTIN As String = xlRange.Cells(iCount, TRN).Value2.ToString()
                     strGSTIN = strGSTIN.PadRight(20)
                     strGSTIN = strGSTIN.Substring(0, 20)
-                    dgv1.Rows(iCount - 2).Cells("GSTIN").Value = strGSTIN.Trim
+                    dgv1.Rows(iRow).Cells("GSTIN").Value = strGSTIN.Trim
                 End If
                 If xlRange.Cells(iCount, Adr).Value2 Is Nothing = False Then
                     Dim strAddress As String = xlRange.Cells(iCount, Adr).Value2.ToString()
                     strAddress = strAddress.PadRight(200)
                     strAddress = strAddress.Substring(0, 200)
-                    dgv1.Rows(iCount - 2).Cells("Address").Value = strAddress.Trim
+                    dgv1.Rows(iRow).Cells("Address").Value = strAddress.Trim
                 End If
                 If xlRange.Cells(iCount, Mob).Value2 Is Nothing = False Then
                     Dim strMobile As String = xlRange.Cells(iCount, Mob).Value2.ToString()
                     strMobile = strMobile.PadRight(20)
                     strMobile = strMobile.Substring(0, 20)
-                    dgv1.Rows(iCount - 2).Cells("MobileNo").Value = strMobile.Trim
+                    dgv1.Rows(iRow).Cells("MobileNo").Value = strMobile.Trim
                 End If
                 If xlRange.Cells(iCount, PhN).Value2 Is Nothing = False Then
                     Dim strPhNo As String = xlRange.Cells(iCount, PhN).Value2.ToString()
                     strPhNo = strPhNo.PadRight(20)
                     strPhNo = strPhNo.Substring(0, 20)
-                    dgv1.Rows(iCount - 2).Cells("PhoneNo").Value = strPhNo.Trim
+                    dgv1.Rows(iRow).Cells("PhoneNo").Value = strPhNo.Trim
                 End If
                 If xlRange.Cells(iCount, EId).Value2 Is Nothing = False Then
                     Dim strEmail As String = xlRange.Cells(iCount, EId).Value2.ToString()
                     strEmail = strEmail.PadRight(30)
                     strEmail = strEmail.Substring(0, 30)
-                    dgv1.Rows(iCount - 2).Cells("EmailId").Value = strEmail.Trim
+                    dgv1.Rows(iRow).Cells("EmailId").Value = strEmail.Trim
                 End If
                 If xlRange.Cells(iCount, LCC).Value2 Is Nothing = False Then
                     Dim strCC As String = xlRange.Cells(iCount, LCC).Value2.ToString()
                     strCC = strCC.PadRight(50)
                     strCC = strCC.Substring(0, 50)
-                    dgv1.Rows(iCount - 2).Cells("LCostCenter").Value = strCC.Trim
+                    dgv1.Rows(iRow).Cells("LCostCenter").Value = strCC.Trim
                 Else
                     ' A blank cost center becomes "MAIN" and a blank area becomes "<NONE>". Export
                     ' maps both to ID 1.
-                    dgv1.Rows(iCount - 2).Cells("LCostCenter").Value = "MAIN"
+                    dgv1.Rows(iRow).Cells("LCostCenter").Value = "MAIN"
                 End If
                 If xlRange.Cells(iCount, Are).Value2 Is Nothing = False Then
                     Dim strArea As String = xlRange.Cells(iCount, Are).Value2.ToString()
                     strArea = strArea.PadRight(50)
                     strArea = strArea.Substring(0, 50)
-                    dgv1.Rows(iCount - 2).Cells("Area").Value = strArea.Trim
+                    dgv1.Rows(iRow).Cells("Area").Value = strArea.Trim
                 Else
-                    dgv1.Rows(iCount - 2).Cells("Area").Value = "<NONE>"
+                    dgv1.Rows(iRow).Cells("Area").Value = "<NONE>"
                 End If
             End If
         Next
@@ -732,22 +732,22 @@ Public Class DataMigration
         For iCount = 2 To iRCount
             pb.Value += 1
             If xlRange.Cells(iCount, 1).Value2 Is Nothing = False Then
-                dgv2.Rows.Add()
-                dgv2.Rows(iCount - 2).Cells("SlNo2").Value = (iCount - 1)
+                Dim iRow As Integer = dgv2.Rows.Add()
+                dgv2.Rows(iRow).Cells("SlNo2").Value = (iCount - 1)
                 Dim strLN As String = xlRange.Cells(iCount, 1).Value2.ToString()
                 strLN = strLN.PadRight(50)
                 strLN = strLN.Substring(0, 50)
-                dgv2.Rows(iCount - 2).Cells("AccountGroup1").Value = strLN.Trim
+                dgv2.Rows(iRow).Cells("AccountGroup1").Value = strLN.Trim
                 ' With the combo at "<NA>" the sheet's column 2 is used, falling back to "<NA>".
                 ' Any other combo choice overrides every row.
                 If cboBaseGroup.Text = "<NA>" Then
                     If xlRange.Cells(iCount, 2).Value2 Is Nothing = False Then
-                        dgv2.Rows(iCount - 2).Cells("BaseGroup").Value = xlRange.Cells(iCount, 2).Value2.ToString()
+                        dgv2.Rows(iRow).Cells("BaseGroup").Value = xlRange.Cells(iCount, 2).Value2.ToString()
                     Else
-                        dgv2.Rows(iCount - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                        dgv2.Rows(iRow).Cells("BaseGroup").Value = cboBaseGroup.Text
                     End If
                 Else
-                    dgv2.Rows(iCount - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                    dgv2.Rows(iRow).Cells("BaseGroup").Value = cboBaseGroup.Text
                 End If
             End If
         Next

@@ -72,93 +72,93 @@ Public Class DataMigration
                 pb.Value = pb.Value + 1
                 lblStatus.Text = i.ToString & "/" & rw.ToString
                 If xlRange.Cells(i, 1).Value2 IsNot Nothing Then
-                    dgv.Rows.Add()
-                    dgv.Rows(i - 2).Cells("SlNo").Value = i - 1
+                    Dim r As Integer = dgv.Rows.Add()
+                    dgv.Rows(r).Cells("SlNo").Value = i - 1
                     Dim st1 As String = xlRange.Cells(i, 1).Value2.ToString
                     st1 = st1.PadRight(50)
                     st1 = st1.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("ItemCode").Value = st1.Trim
+                    dgv.Rows(r).Cells("ItemCode").Value = st1.Trim
 
                     If xlRange.Cells(i, 2).Value2 IsNot Nothing Then
                         Dim st2 As String = xlRange.Cells(i, 2).Value2.ToString
                         st2 = st2.PadRight(100)
                         st2 = st2.Substring(0, 100)
-                        dgv.Rows(i - 2).Cells("ItemName").Value = st2.Trim
+                        dgv.Rows(r).Cells("ItemName").Value = st2.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("ItemName").Value = dgv.Rows(i - 2).Cells("ItemCode").Value
+                        dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value
                     End If
                     If xlRange.Cells(i, 3).Value2 IsNot Nothing Then
                         Dim st3 As String = xlRange.Cells(i, 3).Value2.ToString
                         st3 = st3.PadRight(50)
                         st3 = st3.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("Category").Value = st3.Trim
+                        dgv.Rows(r).Cells("Category").Value = st3.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("Category").Value = "<NONE>"
+                        dgv.Rows(r).Cells("Category").Value = "<NONE>"
                     End If
                     If xlRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("PRate").Value = xlRange.Cells(i, 4).Value2.ToString
+                        dgv.Rows(r).Cells("PRate").Value = xlRange.Cells(i, 4).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("PRate").Value = 0
+                        dgv.Rows(r).Cells("PRate").Value = 0
                     End If
                     If xlRange.Cells(i, 5).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("SRate").Value = xlRange.Cells(i, 5).Value2.ToString
+                        dgv.Rows(r).Cells("SRate").Value = xlRange.Cells(i, 5).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("SRate").Value = 0
+                        dgv.Rows(r).Cells("SRate").Value = 0
                     End If
                     If xlRange.Cells(i, 6).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("MRP").Value = xlRange.Cells(i, 6).Value2.ToString
+                        dgv.Rows(r).Cells("MRP").Value = xlRange.Cells(i, 6).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("MRP").Value = 0
+                        dgv.Rows(r).Cells("MRP").Value = 0
                     End If
                     If xlRange.Cells(i, 7).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("Unit").Value = xlRange.Cells(i, 7).Value2.ToString
+                        dgv.Rows(r).Cells("Unit").Value = xlRange.Cells(i, 7).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("Unit").Value = "BASIC"
+                        dgv.Rows(r).Cells("Unit").Value = "BASIC"
                     End If
                     If xlRange.Cells(i, 8).Value2 IsNot Nothing Then
                         Dim st8 As String = xlRange.Cells(i, 8).Value2.ToString
                         st8 = st8.PadRight(10)
                         st8 = st8.Substring(0, 10)
-                        dgv.Rows(i - 2).Cells("HSNCode").Value = st8.Trim
+                        dgv.Rows(r).Cells("HSNCode").Value = st8.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("HSNCode").Value = "<NONE>"
+                        dgv.Rows(r).Cells("HSNCode").Value = "<NONE>"
                     End If
                     If xlRange.Cells(i, 9).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("GST").Value = xlRange.Cells(i, 9).Value2.ToString
+                        dgv.Rows(r).Cells("GST").Value = xlRange.Cells(i, 9).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("GST").Value = "0"
+                        dgv.Rows(r).Cells("GST").Value = "0"
                     End If
                     If xlRange.Cells(i, 10).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("Cess").Value = xlRange.Cells(i, 10).Value2.ToString
+                        dgv.Rows(r).Cells("Cess").Value = xlRange.Cells(i, 10).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("Cess").Value = "0"
+                        dgv.Rows(r).Cells("Cess").Value = "0"
                     End If
                     If xlRange.Cells(i, 11).Value2 IsNot Nothing Then
                         Dim st11 As String = xlRange.Cells(i, 11).Value2.ToString
                         st11 = st11.PadRight(50)
                         st11 = st11.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("MNF").Value = st11.Trim
+                        dgv.Rows(r).Cells("MNF").Value = st11.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("MNF").Value = "<NONE>"
+                        dgv.Rows(r).Cells("MNF").Value = "<NONE>"
                     End If
                     If xlRange.Cells(i, 12).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("SOH").Value = xlRange.Cells(i, 12).Value2.ToString
+                        dgv.Rows(r).Cells("SOH").Value = xlRange.Cells(i, 12).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("SOH").Value = 0
+                        dgv.Rows(r).Cells("SOH").Value = 0
                     End If
                     If xlRange.Cells(i, 13).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = xlRange.Cells(i, 13).Value2.ToString
+                        dgv.Rows(r).Cells("BarcodeType").Value = xlRange.Cells(i, 13).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = 0
+                        dgv.Rows(r).Cells("BarcodeType").Value = 0
                     End If
                     If xlRange.Cells(i, BCo).Value2 IsNot Nothing Then
                         Dim st14 As String = xlRange.Cells(i, BCo).Value2.ToString
                         st14 = st14.PadRight(30)
                         st14 = st14.Substring(0, 30)
-                        dgv.Rows(i - 2).Cells("BatchCode").Value = st14.Trim
+                        dgv.Rows(r).Cells("BatchCode").Value = st14.Trim
                     End If
                     If xlRange.Cells(i, PNo).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("PLUNO").Value = xlRange.Cells(i, PNo).Value2.ToString
+                        dgv.Rows(r).Cells("PLUNO").Value = xlRange.Cells(i, PNo).Value2.ToString
                     End If
 
 
@@ -166,27 +166,27 @@ Public Class DataMigration
                         Dim st16 As String = xlRange.Cells(i, 16).Value2.ToString
                         st16 = st16.PadRight(50)
                         st16 = st16.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("CostCenter").Value = st16.Trim
+                        dgv.Rows(r).Cells("CostCenter").Value = st16.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("CostCenter").Value = "MAIN"
+                        dgv.Rows(r).Cells("CostCenter").Value = "MAIN"
                     End If
                     If xlRange.Cells(i, Sze).Value2 IsNot Nothing Then
                         Dim st17 As String = xlRange.Cells(i, Sze).Value2.ToString
                         st17 = st17.PadRight(20)
                         st17 = st17.Substring(0, 20)
-                        dgv.Rows(i - 2).Cells("Size").Value = st17.Trim
+                        dgv.Rows(r).Cells("Size").Value = st17.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("Size").Value = "<NA>"
+                        dgv.Rows(r).Cells("Size").Value = "<NA>"
                     End If
                     If xlRange.Cells(i, Pak).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("Pack").Value = xlRange.Cells(i, Pak).Value2.ToString
+                        dgv.Rows(r).Cells("Pack").Value = xlRange.Cells(i, Pak).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("Pack").Value = "1"
+                        dgv.Rows(r).Cells("Pack").Value = "1"
                     End If
                     If xlRange.Cells(i, SUN).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("SaleUnit").Value = xlRange.Cells(i, SUN).Value2.ToString
+                        dgv.Rows(r).Cells("SaleUnit").Value = xlRange.Cells(i, SUN).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("SaleUnit").Value = "BASIC"
+                        dgv.Rows(r).Cells("SaleUnit").Value = "BASIC"
                     End If
                 End If
             Next i
@@ -382,55 +382,55 @@ Public Class DataMigration
             End If
             pb.Value = pb.Value + 1
             If xlRange.Cells(i, 1).Value2 IsNot Nothing Then
-                dgv1.Rows.Add()
-                dgv1.Rows(i - 2).Cells("SlNo1").Value = i - 1
+                Dim r As Integer = dgv1.Rows.Add()
+                dgv1.Rows(r).Cells("SlNo1").Value = i - 1
                 Dim st1 As String = xlRange.Cells(i, 1).Value2.ToString
                 st1 = st1.PadRight(50)
                 st1 = st1.Substring(0, 50)
-                dgv1.Rows(i - 2).Cells("LedgerName").Value = st1.Trim
+                dgv1.Rows(r).Cells("LedgerName").Value = st1.Trim
                 If xlRange.Cells(i, 2).Value2 IsNot Nothing Then
                     Dim st2 As String = xlRange.Cells(i, 2).Value2.ToString
                     st2 = st2.PadRight(100)
                     st2 = st2.Substring(0, 100)
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = st2.Trim
+                    dgv1.Rows(r).Cells("AliasName").Value = st2.Trim
                 Else
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = dgv1.Rows(i - 2).Cells("LedgerName").Value
+                    dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value
                 End If
                 If cboAccountGroup.Text = "<NA>" Then
                     If xlRange.Cells(i, 3).Value2 IsNot Nothing Then
                         Dim st3 As String = xlRange.Cells(i, 3).Value2.ToString
                         st3 = st3.PadRight(50)
                         st3 = st3.Substring(0, 50)
-                        dgv1.Rows(i - 2).Cells("AccountGroup").Value = st3.Trim
+                        dgv1.Rows(r).Cells("AccountGroup").Value = st3.Trim
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("AccountGroup").Value = cboAccountGroup.Text
+                    dgv1.Rows(r).Cells("AccountGroup").Value = cboAccountGroup.Text
 
                 End If
                 If cboDrCr.Text = "<NA>" Then
                     If xlRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv1.Rows(i - 2).Cells("Type").Value = xlRange.Cells(i, 4).Value2.ToString
+                        dgv1.Rows(r).Cells("Type").Value = xlRange.Cells(i, 4).Value2.ToString
                     Else
-                        dgv1.Rows(i - 2).Cells("Type").Value = "Cr"
+                        dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("Type").Value = cboDrCr.Text
+                    dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
                 If xlRange.Cells(i, 5).Value2 IsNot Nothing Then
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = xlRange.Cells(i, 5).Value2.ToString
+                    dgv1.Rows(r).Cells("OpBalance").Value = xlRange.Cells(i, 5).Value2.ToString
                 Else
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = 0
+                    dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
                 If xlRange.Cells(i, 6).Value2 IsNot Nothing Then
                     Dim st6 As String = xlRange.Cells(i, 6).Value2.ToString
                     st6 = st6.PadRight(30)
                     st6 = st6.Substring(0, 30)
-                    dgv1.Rows(i - 2).Cells("State").Value = st6.Trim
+                    dgv1.Rows(r).Cells("State").Value = st6.Trim
                 Else
                     If cboState.Text = "<NA>" Then
-                        dgv1.Rows(i - 2).Cells("State").Value = "Kerala - 32"
+                        dgv1.Rows(r).Cells("State").Value = "Kerala - 32"
                     Else
-                        dgv1.Rows(i - 2).Cells("State").Value = cboState.Text
+                        dgv1.Rows(r).Cells("State").Value = cboState.Text
 
                     End If
                 End If
@@ -438,47 +438,47 @@ Public Class DataMigration
                     Dim st7 As String = xlRange.Cells(i, 7).Value2.ToString
                     st7 = st7.PadRight(20)
                     st7 = st7.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("GSTIN").Value = st7.Trim
+                    dgv1.Rows(r).Cells("GSTIN").Value = st7.Trim
                 End If
                 If xlRange.Cells(i, 8).Value2 IsNot Nothing Then
                     Dim st8 As String = xlRange.Cells(i, 8).Value2.ToString
                     st8 = st8.PadRight(200)
                     st8 = st8.Substring(0, 200)
-                    dgv1.Rows(i - 2).Cells("Address").Value = st8.Trim
+                    dgv1.Rows(r).Cells("Address").Value = st8.Trim
                 End If
                 If xlRange.Cells(i, 9).Value2 IsNot Nothing Then
                     Dim st9 As String = xlRange.Cells(i, 9).Value2.ToString
                     st9 = st9.PadRight(20)
                     st9 = st9.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("MobileNo").Value = st9.Trim
+                    dgv1.Rows(r).Cells("MobileNo").Value = st9.Trim
                 End If
                 If xlRange.Cells(i, 10).Value2 IsNot Nothing Then
                     Dim st10 As String = xlRange.Cells(i, 10).Value2.ToString
                     st10 = st10.PadRight(20)
                     st10 = st10.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("PhoneNo").Value = st10.Trim
+                    dgv1.Rows(r).Cells("PhoneNo").Value = st10.Trim
                 End If
                 If xlRange.Cells(i, 11).Value2 IsNot Nothing Then
                     Dim st11 As String = xlRange.Cells(i, 11).Value2.ToString
                     st11 = st11.PadRight(30)
                     st11 = st11.Substring(0, 30)
-                    dgv1.Rows(i - 2).Cells("EmailId").Value = st11.Trim
+                    dgv1.Rows(r).Cells("EmailId").Value = st11.Trim
                 End If
                 If xlRange.Cells(i, 12).Value2 IsNot Nothing Then
                     Dim st12 As String = xlRange.Cells(i, 12).Value2.ToString
                     st12 = st12.PadRight(50)
                     st12 = st12.Substring(0, 50)
-                    dgv1.Rows(i - 2).Cells("LCostCenter").Value = st12.Trim
+                    dgv1.Rows(r).Cells("LCostCenter").Value = st12.Trim
                 Else
-                    dgv1.Rows(i - 2).Cells("LCostCenter").Value = "MAIN"
+                    dgv1.Rows(r).Cells("LCostCenter").Value = "MAIN"
                 End If
                 If xlRange.Cells(i, 13).Value2 IsNot Nothing Then
                     Dim st13 As String = xlRange.Cells(i, 13).Value2.ToString
                     st13 = st13.PadRight(50)
                     st13 = st13.Substring(0, 50)
-                    dgv1.Rows(i - 2).Cells("Area").Value = st13.Trim
+                    dgv1.Rows(r).Cells("Area").Value = st13.Trim
                 Else
-                    dgv1.Rows(i - 2).Cells("Area").Value = "<NONE>"
+                    dgv1.Rows(r).Cells("Area").Value = "<NONE>"
                 End If
             End If
         Next
@@ -634,20 +634,20 @@ Public Class DataMigration
         For i As Integer = 2 To rw
             pb.Value = pb.Value + 1
             If xlRange.Cells(i, 1).Value2 IsNot Nothing Then
-                dgv2.Rows.Add()
-                dgv2.Rows(i - 2).Cells("SlNo2").Value = i - 1
+                Dim r As Integer = dgv2.Rows.Add()
+                dgv2.Rows(r).Cells("SlNo2").Value = i - 1
                 Dim st1 As String = xlRange.Cells(i, 1).Value2.ToString
                 st1 = st1.PadRight(50)
                 st1 = st1.Substring(0, 50)
-                dgv2.Rows(i - 2).Cells("AccountGroup1").Value = st1.Trim
+                dgv2.Rows(r).Cells("AccountGroup1").Value = st1.Trim
                 If cboBaseGroup.Text = "<NA>" Then
                     If xlRange.Cells(i, 2).Value2 IsNot Nothing Then
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = xlRange.Cells(i, 2).Value2.ToString
+                        dgv2.Rows(r).Cells("BaseGroup").Value = xlRange.Cells(i, 2).Value2.ToString
                     Else
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                        dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                     End If
                 Else
-                    dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                    dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                 End If
             End If
         Next

@@ -66,68 +66,68 @@ Public Class DataMigration
                 ' Only rows with a value in column 1 become grid rows; rows with a blank first
                 ' cell are skipped.
                 If excelRange.Cells(i, 1).Value2 Is Nothing = False Then
-                    dgv.Rows.Add()
+                    Dim r As Integer = dgv.Rows.Add()
 
                     ' SlNo is the sheet row number minus one, so sheet row 2 (the first after the
                     ' header) shows SlNo 1.
-                    dgv.Rows(i - 2).Cells("SlNo").Value = i - 1    'SlNo
+                    dgv.Rows(r).Cells("SlNo").Value = i - 1    'SlNo
                     CelValue = excelRange.Cells(i, ICo).Value2.ToString()
                     ' Padding first means Substring never throws on short text. Example: "AB" pads
                     ' to 50, is cut at 50 and trimmed back to "AB"; a 60-character code keeps its
                     ' first 50.
                     CelValue = CelValue.PadRight(50) '50 character
                     CelValue = CelValue.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("ItemCode").Value = CelValue.Trim    'Item Code
+                    dgv.Rows(r).Cells("ItemCode").Value = CelValue.Trim    'Item Code
 
                     If excelRange.Cells(i, INa).Value2 Is Nothing = False Then
                         CelValue = excelRange.Cells(i, INa).Value2.ToString()
                         CelValue = CelValue.PadRight(100) '100 character
                         CelValue = CelValue.Substring(0, 100)
-                        dgv.Rows(i - 2).Cells("ItemName").Value = CelValue.Trim    'Item name
+                        dgv.Rows(r).Cells("ItemName").Value = CelValue.Trim    'Item name
                     Else
                         ' An item with no name takes its code as its name.
-                        dgv.Rows(i - 2).Cells("ItemName").Value = dgv.Rows(i - 2).Cells("ItemCode").Value 'Item name
+                        dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value 'Item name
                     End If
 
                     If excelRange.Cells(i, Cat).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("Category").Value = excelRange.Cells(i, Cat).Value2.ToString    'Category
+                        dgv.Rows(r).Cells("Category").Value = excelRange.Cells(i, Cat).Value2.ToString    'Category
                     Else
-                        dgv.Rows(i - 2).Cells("Category").Value = "<NONE>"
+                        dgv.Rows(r).Cells("Category").Value = "<NONE>"
                     End If
 
                     If excelRange.Cells(i, PRat).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("PRate").Value = excelRange.Cells(i, PRat).Value2.ToString    'Purchase Rate
+                        dgv.Rows(r).Cells("PRate").Value = excelRange.Cells(i, PRat).Value2.ToString    'Purchase Rate
                     Else
-                        dgv.Rows(i - 2).Cells("PRate").Value = 0    'Purchase Rate
+                        dgv.Rows(r).Cells("PRate").Value = 0    'Purchase Rate
                     End If
                     If excelRange.Cells(i, SRat).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("SRate").Value = excelRange.Cells(i, SRat).Value2.ToString    'Sales Rate
+                        dgv.Rows(r).Cells("SRate").Value = excelRange.Cells(i, SRat).Value2.ToString    'Sales Rate
                     Else
-                        dgv.Rows(i - 2).Cells("SRate").Value = 0    'Sales Rate
+                        dgv.Rows(r).Cells("SRate").Value = 0    'Sales Rate
                     End If
                     If excelRange.Cells(i, VPer).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("VAT").Value = excelRange.Cells(i, VPer).Value2.ToString   'VAT
+                        dgv.Rows(r).Cells("VAT").Value = excelRange.Cells(i, VPer).Value2.ToString   'VAT
                     Else
-                        dgv.Rows(i - 2).Cells("VAT").Value = "0"
+                        dgv.Rows(r).Cells("VAT").Value = "0"
                     End If
                     If excelRange.Cells(i, Mnf1).Value2 Is Nothing = False Then
                         CelValue = excelRange.Cells(i, Mnf1).Value2.ToString()
                         CelValue = CelValue.PadRight(50) '50 character
                         CelValue = CelValue.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("MNF").Value = CelValue.Trim    'Manufacturer
+                        dgv.Rows(r).Cells("MNF").Value = CelValue.Trim    'Manufacturer
                     Else
-                        dgv.Rows(i - 2).Cells("MNF").Value = "<NONE>"
+                        dgv.Rows(r).Cells("MNF").Value = "<NONE>"
                     End If
                     If excelRange.Cells(i, SOH1).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("SOH").Value = excelRange.Cells(i, SOH1).Value2.ToString   'Stock on hand
+                        dgv.Rows(r).Cells("SOH").Value = excelRange.Cells(i, SOH1).Value2.ToString   'Stock on hand
                     Else
-                        dgv.Rows(i - 2).Cells("SOH").Value = 0
+                        dgv.Rows(r).Cells("SOH").Value = 0
                     End If
 
                     If excelRange.Cells(i, BCT).Value2 Is Nothing = False Then
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = excelRange.Cells(i, BCT).Value2.ToString   'Barcode type
+                        dgv.Rows(r).Cells("BarcodeType").Value = excelRange.Cells(i, BCT).Value2.ToString   'Barcode type
                     Else
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = 0
+                        dgv.Rows(r).Cells("BarcodeType").Value = 0
                     End If
 
                     If excelRange.Cells(i, BCo).Value2 Is Nothing = False Then
@@ -136,7 +136,7 @@ Public Class DataMigration
                         CelValue = CelValue.Substring(0, 30)
                         ' A missing batch code leaves the cell Nothing, and CStr turns that into
                         ' "", so no batch is made.
-                        dgv.Rows(i - 2).Cells("BatchCode").Value = CelValue.Trim    'Batch code
+                        dgv.Rows(r).Cells("BatchCode").Value = CelValue.Trim    'Batch code
                     End If
                 End If
 
@@ -286,59 +286,59 @@ Public Class DataMigration
 
             pb.Value = pb.Value + 1
             If excelRange.Cells(i, LNa).Value2 Is Nothing = False Then
-                dgv1.Rows.Add()
+                Dim r As Integer = dgv1.Rows.Add()
 
-                dgv1.Rows(i - 2).Cells("SlNo1").Value = i - 1 'Sl No
-                dgv1.Rows(i - 2).Cells("LedgerName").Value = excelRange.Cells(i, LNa).Value2.ToString() 'Ledger Name
+                dgv1.Rows(r).Cells("SlNo1").Value = i - 1 'Sl No
+                dgv1.Rows(r).Cells("LedgerName").Value = excelRange.Cells(i, LNa).Value2.ToString() 'Ledger Name
 
                 If excelRange.Cells(i, ANa).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = excelRange.Cells(i, ANa).Value2.ToString() 'Alias Name
+                    dgv1.Rows(r).Cells("AliasName").Value = excelRange.Cells(i, ANa).Value2.ToString() 'Alias Name
                 Else
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = dgv1.Rows(i - 2).Cells("LedgerName").Value 'Alias Name
+                    dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value 'Alias Name
                 End If
                 ' "<NA>" takes each row's group from the sheet. Any other choice overrides every
                 ' row. An empty sheet cell leaves the group blank, and export then skips the row.
                 If cboAccountGroup.Text = "<NA>" Then
                     If excelRange.Cells(i, AGr).Value2 Is Nothing = False Then
-                        dgv1.Rows(i - 2).Cells("AccountGroup").Value = excelRange.Cells(i, AGr).Value2.ToString() 'Account group
+                        dgv1.Rows(r).Cells("AccountGroup").Value = excelRange.Cells(i, AGr).Value2.ToString() 'Account group
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("AccountGroup").Value = cboAccountGroup.Text
+                    dgv1.Rows(r).Cells("AccountGroup").Value = cboAccountGroup.Text
                 End If
 
                 ' "<NA>" takes each row's type from the sheet, defaulting to "Cr" when the cell is
                 ' empty.
                 If cboDrCr.Text = "<NA>" Then
                     If excelRange.Cells(i, Tpe).Value2 Is Nothing = False Then
-                        dgv1.Rows(i - 2).Cells("Type").Value = excelRange.Cells(i, Tpe).Value2.ToString() 'Type
+                        dgv1.Rows(r).Cells("Type").Value = excelRange.Cells(i, Tpe).Value2.ToString() 'Type
                     Else
-                        dgv1.Rows(i - 2).Cells("Type").Value = "Cr"
+                        dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("Type").Value = cboDrCr.Text
+                    dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
 
 
                 If excelRange.Cells(i, OPB).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = excelRange.Cells(i, OPB).Value2.ToString() 'Op.Balance
+                    dgv1.Rows(r).Cells("OpBalance").Value = excelRange.Cells(i, OPB).Value2.ToString() 'Op.Balance
                 Else
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = 0
+                    dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
 
                 If excelRange.Cells(i, TRN).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("TRN1").Value = excelRange.Cells(i, TRN).Value2.ToString() 'TRN
+                    dgv1.Rows(r).Cells("TRN1").Value = excelRange.Cells(i, TRN).Value2.ToString() 'TRN
                 End If
                 If excelRange.Cells(i, Adr).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("Address").Value = excelRange.Cells(i, Adr).Value2.ToString() 'Address
+                    dgv1.Rows(r).Cells("Address").Value = excelRange.Cells(i, Adr).Value2.ToString() 'Address
                 End If
                 If excelRange.Cells(i, Mob).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("MobileNo").Value = excelRange.Cells(i, Mob).Value2.ToString() 'MobileNo
+                    dgv1.Rows(r).Cells("MobileNo").Value = excelRange.Cells(i, Mob).Value2.ToString() 'MobileNo
                 End If
                 If excelRange.Cells(i, PhN).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("PhoneNo").Value = excelRange.Cells(i, PhN).Value2.ToString() 'Phone No
+                    dgv1.Rows(r).Cells("PhoneNo").Value = excelRange.Cells(i, PhN).Value2.ToString() 'Phone No
                 End If
                 If excelRange.Cells(i, EId).Value2 Is Nothing = False Then
-                    dgv1.Rows(i - 2).Cells("EmailId").Value = excelRange.Cells(i, EId).Value2.ToString() 'Email
+                    dgv1.Rows(r).Cells("EmailId").Value = excelRange.Cells(i, EId).Value2.ToString() 'Email
                 End If
             End If
 
@@ -516,20 +516,20 @@ Public Class DataMigration
 
             pb.Value = pb.Value + 1
             If excelRange.Cells(i, 1).Value2 Is Nothing = False Then
-                dgv2.Rows.Add()
+                Dim r As Integer = dgv2.Rows.Add()
 
-                dgv2.Rows(i - 2).Cells("SlNo2").Value = i - 1 'Sl No
-                dgv2.Rows(i - 2).Cells("AccountGroup1").Value = excelRange.Cells(i, 1).Value2.ToString() 'Account group
+                dgv2.Rows(r).Cells("SlNo2").Value = i - 1 'Sl No
+                dgv2.Rows(r).Cells("AccountGroup1").Value = excelRange.Cells(i, 1).Value2.ToString() 'Account group
                 If cboBaseGroup.Text = "<NA>" Then
                     If excelRange.Cells(i, 2).Value2 Is Nothing = False Then
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = excelRange.Cells(i, 2).Value2.ToString() 'Base group
+                        dgv2.Rows(r).Cells("BaseGroup").Value = excelRange.Cells(i, 2).Value2.ToString() 'Base group
                     Else
                         ' With "<NA>" chosen and an empty sheet cell, the base group becomes
                         ' "<NA>", which export skips.
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                        dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                     End If
                 Else
-                    dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                    dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                 End If
             End If
 

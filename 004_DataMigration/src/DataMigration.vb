@@ -89,113 +89,113 @@ Public Class DataMigration
                 pb.Value += 1 : lblStatus.Text = i.ToString + "/" + rw.ToString
                 '1. ItemCode -- Text
                 If oRange.Cells(i, ICo).Value2 IsNot Nothing Then
-                    dgv.Rows.Add()
-                    dgv.Rows(i - 2).Cells("SlNo").Value = i - 1
+                    Dim r As Integer = dgv.Rows.Add()
+                    dgv.Rows(r).Cells("SlNo").Value = i - 1
                     Dim s As String = oRange.Cells(i, ICo).Value2.ToString
                     ' Padding first lets Substring cut to a fixed length without failing on short
                     ' text, and Trim removes the padding again: "ABC" stays "ABC", while a
                     ' 60-character code keeps its first 50.
                     s = s.PadRight(50) : s = s.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("ItemCode").Value = s.Trim
+                    dgv.Rows(r).Cells("ItemCode").Value = s.Trim
                     '2. ItemName
                     If oRange.Cells(i, 2).Value2 IsNot Nothing Then
                         Dim sName As String = oRange.Cells(i, 2).Value2.ToString
                         sName = sName.PadRight(100) : sName = sName.Substring(0, 100)
-                        dgv.Rows(i - 2).Cells("ItemName").Value = sName.Trim
+                        dgv.Rows(r).Cells("ItemName").Value = sName.Trim
                     Else
                         ' A blank name falls back to the item code.
-                        dgv.Rows(i - 2).Cells("ItemName").Value = dgv.Rows(i - 2).Cells("ItemCode").Value
+                        dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value
                     End If
                     '3. Category
                     If oRange.Cells(i, 3).Value2 IsNot Nothing Then
                         Dim sCategory As String = oRange.Cells(i, 3).Value2.ToString
                         sCategory = sCategory.PadRight(50) : sCategory = sCategory.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("Category").Value = sCategory.Trim
+                        dgv.Rows(r).Cells("Category").Value = sCategory.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("Category").Value = "<NONE>"
+                        dgv.Rows(r).Cells("Category").Value = "<NONE>"
                     End If
                     '4. P.Rate
                     If oRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("PRate").Value = oRange.Cells(i, 4).Value2.ToString
+                        dgv.Rows(r).Cells("PRate").Value = oRange.Cells(i, 4).Value2.ToString
                     Else
                         ' Blank numeric cells default to 0. The export reads every number through
                         ' Val, so text and numbers both work.
-                        dgv.Rows(i - 2).Cells("PRate").Value = 0
+                        dgv.Rows(r).Cells("PRate").Value = 0
                     End If
                     '5. S.Rate
                     If oRange.Cells(i, 5).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("SRate").Value = oRange.Cells(i, 5).Value2.ToString
+                        dgv.Rows(r).Cells("SRate").Value = oRange.Cells(i, 5).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("SRate").Value = 0
+                        dgv.Rows(r).Cells("SRate").Value = 0
                     End If
                     '6. MRP
                     If oRange.Cells(i, 6).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("MRP").Value = oRange.Cells(i, 6).Value2.ToString
+                        dgv.Rows(r).Cells("MRP").Value = oRange.Cells(i, 6).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("MRP").Value = 0
+                        dgv.Rows(r).Cells("MRP").Value = 0
                     End If
                     '7. Unit
                     If oRange.Cells(i, 7).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("Unit").Value = oRange.Cells(i, 7).Value2.ToString
+                        dgv.Rows(r).Cells("Unit").Value = oRange.Cells(i, 7).Value2.ToString
                     Else
                         ' A blank unit defaults to "BASIC".
-                        dgv.Rows(i - 2).Cells("Unit").Value = "BASIC"
+                        dgv.Rows(r).Cells("Unit").Value = "BASIC"
                     End If
                     '8. HSNCode
                     If oRange.Cells(i, 8).Value2 IsNot Nothing Then
                         Dim sHSN As String = oRange.Cells(i, 8).Value2.ToString
                         sHSN = sHSN.PadRight(10) : sHSN = sHSN.Substring(0, 10)
-                        dgv.Rows(i - 2).Cells("HSNCode").Value = sHSN.Trim
+                        dgv.Rows(r).Cells("HSNCode").Value = sHSN.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("HSNCode").Value = "<NONE>"
+                        dgv.Rows(r).Cells("HSNCode").Value = "<NONE>"
                     End If
                     '9. GST
                     If oRange.Cells(i, 9).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("GST").Value = oRange.Cells(i, 9).Value2.ToString
+                        dgv.Rows(r).Cells("GST").Value = oRange.Cells(i, 9).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("GST").Value = "0"
+                        dgv.Rows(r).Cells("GST").Value = "0"
                     End If
                     '10. Cess
                     If oRange.Cells(i, 10).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("Cess").Value = oRange.Cells(i, 10).Value2.ToString
+                        dgv.Rows(r).Cells("Cess").Value = oRange.Cells(i, 10).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("Cess").Value = "0"
+                        dgv.Rows(r).Cells("Cess").Value = "0"
                     End If
                     '11 Manufacture
                     If oRange.Cells(i, Mnf1).Value2 IsNot Nothing Then
                         Dim sMnf As String = oRange.Cells(i, Mnf1).Value2.ToString
                         sMnf = sMnf.PadRight(50) : sMnf = sMnf.Substring(0, 50)
-                        dgv.Rows(i - 2).Cells("MNF").Value = sMnf.Trim
+                        dgv.Rows(r).Cells("MNF").Value = sMnf.Trim
                     Else
-                        dgv.Rows(i - 2).Cells("MNF").Value = "<NONE>"
+                        dgv.Rows(r).Cells("MNF").Value = "<NONE>"
                     End If
                     '12. Stock On Hand (OPENING STOCK)
                     If oRange.Cells(i, SOH1).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("SOH").Value = oRange.Cells(i, SOH1).Value2.ToString
+                        dgv.Rows(r).Cells("SOH").Value = oRange.Cells(i, SOH1).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("SOH").Value = 0
+                        dgv.Rows(r).Cells("SOH").Value = 0
                     End If
                     '13. Barcode Type (Batch Type)  0 or 1 or 2
                     If oRange.Cells(i, BCT).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = oRange.Cells(i, BCT).Value2.ToString
+                        dgv.Rows(r).Cells("BarcodeType").Value = oRange.Cells(i, BCT).Value2.ToString
                     Else
-                        dgv.Rows(i - 2).Cells("BarcodeType").Value = 0
+                        dgv.Rows(r).Cells("BarcodeType").Value = 0
                     End If
                     '14 Batch Code
                     If oRange.Cells(i, BCo).Value2 IsNot Nothing Then
                         Dim sBatch As String = oRange.Cells(i, BCo).Value2.ToString
                         sBatch = sBatch.PadRight(30) : sBatch = sBatch.Substring(0, 30)
-                        dgv.Rows(i - 2).Cells("BatchCode").Value = sBatch.Trim
+                        dgv.Rows(r).Cells("BatchCode").Value = sBatch.Trim
                     End If
                     '15 PLU no
                     If oRange.Cells(i, PNo).Value2 IsNot Nothing Then
-                        dgv.Rows(i - 2).Cells("PLUNo").Value = oRange.Cells(i, PNo).Value2.ToString
+                        dgv.Rows(r).Cells("PLUNo").Value = oRange.Cells(i, PNo).Value2.ToString
                     End If
                     '16 Description
                     If oRange.Cells(i, 16).Value2 IsNot Nothing Then
                         Dim sDesc As String = oRange.Cells(i, 16).Value2.ToString
                         sDesc = sDesc.PadRight(200) : sDesc = sDesc.Substring(0, 200)
-                        dgv.Rows(i - 2).Cells("Description").Value = sDesc.Trim
+                        dgv.Rows(r).Cells("Description").Value = sDesc.Trim
                     End If
 
                 End If
@@ -412,18 +412,18 @@ Public Class DataMigration
             pb.Value += 1
             '1. Ledger Name -- Text (must)
             If oRange.Cells(i, 1).Value2 IsNot Nothing Then
-                dgv1.Rows.Add()
-                dgv1.Rows(i - 2).Cells("SlNo1").Value = i - 1
+                Dim r As Integer = dgv1.Rows.Add()
+                dgv1.Rows(r).Cells("SlNo1").Value = i - 1
                 Dim s As String = oRange.Cells(i, 1).Value2.ToString
                 s = s.PadRight(50) : s = s.Substring(0, 50)
-                dgv1.Rows(i - 2).Cells("LedgerName").Value = s.Trim
+                dgv1.Rows(r).Cells("LedgerName").Value = s.Trim
                 '2. Alias Name (o/p)
                 If oRange.Cells(i, 2).Value2 IsNot Nothing Then
                     Dim s1 As String = oRange.Cells(i, 2).Value2.ToString
                     s1 = s1.PadRight(100) : s1 = s1.Substring(0, 100)
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = s1.Trim
+                    dgv1.Rows(r).Cells("AliasName").Value = s1.Trim
                 Else
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = dgv1.Rows(i - 2).Cells("LedgerName").Value
+                    dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value
                 End If
 
                 '3. AccountGroup (OPTIONAL) Ledger Group(Any of CustomerS/Supplier)-- Text otherwise leave line blank; must Group- customer or supplier
@@ -431,56 +431,56 @@ Public Class DataMigration
                     If oRange.Cells(i, 3).Value2 IsNot Nothing Then
                         Dim s2 As String = oRange.Cells(i, 3).Value2.ToString
                         s2 = s2.PadRight(50) : s2 = s2.Substring(0, 50)
-                        dgv1.Rows(i - 2).Cells("AccountGroup").Value = s2.Trim
+                        dgv1.Rows(r).Cells("AccountGroup").Value = s2.Trim
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("AccountGroup").Value = cboAccountGroup.Text
+                    dgv1.Rows(r).Cells("AccountGroup").Value = cboAccountGroup.Text
                 End If
                 '4. Type  (DEFAULT Cr)'
                 If cboDrCr.Text = "<NA>" Then
                     If oRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv1.Rows(i - 2).Cells("Type").Value = oRange.Cells(i, 4).Value2.ToString
+                        dgv1.Rows(r).Cells("Type").Value = oRange.Cells(i, 4).Value2.ToString
                     Else
-                        dgv1.Rows(i - 2).Cells("Type").Value = "Cr"
+                        dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("Type").Value = cboDrCr.Text
+                    dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
                 '5. Op.Balance 
                 If oRange.Cells(i, 5).Value2 IsNot Nothing Then
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = oRange.Cells(i, 5).Value2.ToString
+                    dgv1.Rows(r).Cells("OpBalance").Value = oRange.Cells(i, 5).Value2.ToString
                 Else
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = 0
+                    dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
                 '6. GSTIN
                 If oRange.Cells(i, 6).Value2 IsNot Nothing Then
                     Dim s5 As String = oRange.Cells(i, 6).Value2.ToString
                     s5 = s5.PadRight(20) : s5 = s5.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("GSTIN").Value = s5.Trim
+                    dgv1.Rows(r).Cells("GSTIN").Value = s5.Trim
                 End If
                 '7. Address
                 If oRange.Cells(i, 7).Value2 IsNot Nothing Then
                     Dim s6 As String = oRange.Cells(i, 7).Value2.ToString
                     s6 = s6.PadRight(200) : s6 = s6.Substring(0, 200)
-                    dgv1.Rows(i - 2).Cells("Address").Value = s6.Trim 'get address up to 200 chars
+                    dgv1.Rows(r).Cells("Address").Value = s6.Trim 'get address up to 200 chars
                 End If
                 '8. MobileNo
                 If oRange.Cells(i, 8).Value2 IsNot Nothing Then
                     Dim s7 As String = oRange.Cells(i, 8).Value2.ToString
                     s7 = s7.PadRight(20) : s7 = s7.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("MobileNo").Value = s7.Trim
+                    dgv1.Rows(r).Cells("MobileNo").Value = s7.Trim
                 End If
                 '9. PhoneNo
                 If oRange.Cells(i, 9).Value2 IsNot Nothing Then
                     Dim s8 As String = oRange.Cells(i, 9).Value2.ToString
                     s8 = s8.PadRight(20) : s8 = s8.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("PhoneNo").Value = s8.Trim
+                    dgv1.Rows(r).Cells("PhoneNo").Value = s8.Trim
                 End If
                 '10. EmailId
                 If oRange.Cells(i, 10).Value2 IsNot Nothing Then
                     Dim s9 As String = oRange.Cells(i, 10).Value2.ToString
                     s9 = s9.PadRight(30) : s9 = s9.Substring(0, 30)
-                    dgv1.Rows(i - 2).Cells("EmailId").Value = s9.Trim
+                    dgv1.Rows(r).Cells("EmailId").Value = s9.Trim
                 End If
             End If
         Next
@@ -660,23 +660,23 @@ Public Class DataMigration
             pb.Value += 1
             '1. account Group Name -- Text (must)
             If oRange.Cells(i, 1).Value2 IsNot Nothing Then
-                dgv2.Rows.Add()
-                dgv2.Rows(i - 2).Cells("SlNo2").Value = i - 1
+                Dim r As Integer = dgv2.Rows.Add()
+                dgv2.Rows(r).Cells("SlNo2").Value = i - 1
                 Dim s As String = oRange.Cells(i, 1).Value2.ToString
                 s = s.PadRight(50) : s = s.Substring(0, 50)
-                dgv2.Rows(i - 2).Cells("AccountGroup1").Value = s.Trim
+                dgv2.Rows(r).Cells("AccountGroup1").Value = s.Trim
 
                 '2 Base Group
                 If cboBaseGroup.Text = "<NA>" Then
                     ' The combo overrides the sheet value unless it is "<NA>". A blank cell then
                     ' becomes "<NA>", which the export skips.
                     If oRange.Cells(i, 2).Value2 IsNot Nothing Then
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = oRange.Cells(i, 2).Value2.ToString
+                        dgv2.Rows(r).Cells("BaseGroup").Value = oRange.Cells(i, 2).Value2.ToString
                     Else
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                        dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                     End If
                 Else
-                    dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                    dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                 End If
             End If
         Next

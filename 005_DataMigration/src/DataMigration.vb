@@ -95,11 +95,9 @@ Public Class DataMigration
                 ' A row whose column 1 is empty is skipped entirely, so column 1 also guarantees
                 ' the code read below is not Nothing.
                 If range.Cells(i, 1).Value2 Is Nothing Then Continue For
-                dgv.Rows.Add()
-                ' Writing to Rows(i - 2) assumes every earlier sheet row added a grid row. That
-                ' holds only while column 1 has no blanks above row i. Sheet row 2 shows as SlNo
-                ' 1.
-                dgv.Rows(i - 2).Cells("SlNo").Value = i - 1
+                Dim r As Integer = dgv.Rows.Add()
+                ' The values go to the grid row just added. Sheet row 2 shows as SlNo 1.
+                dgv.Rows(r).Cells("SlNo").Value = i - 1
 
                 Dim Code As String = range.Cells(i, ICo).Value2.ToString
                 ' Padding and then cutting caps the text at 50 characters without throwing on
@@ -107,107 +105,107 @@ Public Class DataMigration
                 ' first 50. Trim then also drops the source's own edge spaces.
                 Code = Code.PadRight(50)
                 Code = Code.Substring(0, 50)
-                dgv.Rows(i - 2).Cells("ItemCode").Value = Code.Trim
+                dgv.Rows(r).Cells("ItemCode").Value = Code.Trim
 
                 If Not range.Cells(i, INa).Value2 Is Nothing Then
                     Dim Name As String = range.Cells(i, INa).Value2.ToString
                     Name = Name.PadRight(100)
                     Name = Name.Substring(0, 100)
-                    dgv.Rows(i - 2).Cells("ItemName").Value = Name.Trim
+                    dgv.Rows(r).Cells("ItemName").Value = Name.Trim
                 Else
                     ' A blank name falls back to the already trimmed item code.
-                    dgv.Rows(i - 2).Cells("ItemName").Value = dgv.Rows(i - 2).Cells("ItemCode").Value
+                    dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value
                 End If
 
                 If Not range.Cells(i, Cat).Value2 Is Nothing Then
                     Dim CatName As String = range.Cells(i, Cat).Value2.ToString
                     CatName = CatName.PadRight(50)
                     CatName = CatName.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("Category").Value = CatName.Trim
+                    dgv.Rows(r).Cells("Category").Value = CatName.Trim
                 Else
 
-                    dgv.Rows(i - 2).Cells("Category").Value = "<NONE>"
+                    dgv.Rows(r).Cells("Category").Value = "<NONE>"
                 End If
 
                 If Not range.Cells(i, PRat).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("PRate").Value = range.Cells(i, PRat).Value2.ToString
+                    dgv.Rows(r).Cells("PRate").Value = range.Cells(i, PRat).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("PRate").Value = 0
+                    dgv.Rows(r).Cells("PRate").Value = 0
                 End If
 
                 If Not range.Cells(i, SRat).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("SRate").Value = range.Cells(i, SRat).Value2.ToString
+                    dgv.Rows(r).Cells("SRate").Value = range.Cells(i, SRat).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("SRate").Value = 0
+                    dgv.Rows(r).Cells("SRate").Value = 0
                 End If
 
                 If Not range.Cells(i, Unt).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("Unit").Value = range.Cells(i, Unt).Value2.ToString
+                    dgv.Rows(r).Cells("Unit").Value = range.Cells(i, Unt).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("Unit").Value = "BASIC"
+                    dgv.Rows(r).Cells("Unit").Value = "BASIC"
                 End If
 
                 If Not range.Cells(i, Vat).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("VATPer").Value = range.Cells(i, Vat).Value2.ToString
+                    dgv.Rows(r).Cells("VATPer").Value = range.Cells(i, Vat).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("VATPer").Value = "0"
+                    dgv.Rows(r).Cells("VATPer").Value = "0"
                 End If
 
                 If Not range.Cells(i, Mnf1).Value2 Is Nothing Then
                     Dim MnfName As String = range.Cells(i, Mnf1).Value2.ToString
                     MnfName = MnfName.PadRight(50)
                     MnfName = MnfName.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("MNF").Value = MnfName.Trim
+                    dgv.Rows(r).Cells("MNF").Value = MnfName.Trim
                 Else
-                    dgv.Rows(i - 2).Cells("MNF").Value = "<NONE>"
+                    dgv.Rows(r).Cells("MNF").Value = "<NONE>"
                 End If
 
                 If Not range.Cells(i, SOH1).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("SOH").Value = range.Cells(i, SOH1).Value2.ToString
+                    dgv.Rows(r).Cells("SOH").Value = range.Cells(i, SOH1).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("SOH").Value = 0
+                    dgv.Rows(r).Cells("SOH").Value = 0
                 End If
 
                 If Not range.Cells(i, BCT).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("BarcodeType").Value = range.Cells(i, BCT).Value2.ToString
+                    dgv.Rows(r).Cells("BarcodeType").Value = range.Cells(i, BCT).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("BarcodeType").Value = 0
+                    dgv.Rows(r).Cells("BarcodeType").Value = 0
                 End If
 
                 If Not range.Cells(i, BCo).Value2 Is Nothing Then
                     Dim Bat As String = range.Cells(i, BCo).Value2.ToString
                     Bat = Bat.PadRight(30)
                     Bat = Bat.Substring(0, 30)
-                    dgv.Rows(i - 2).Cells("BatchCode").Value = Bat.Trim
+                    dgv.Rows(r).Cells("BatchCode").Value = Bat.Trim
                 End If
 
                 If Not range.Cells(i, PNo).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("PLUNO").Value = range.Cells(i, PNo).Value2.ToString
+                    dgv.Rows(r).Cells("PLUNO").Value = range.Cells(i, PNo).Value2.ToString
                 End If
 
                 If Not range.Cells(i, COC).Value2 Is Nothing Then
                     Dim Cost As String = range.Cells(i, COC).Value2.ToString
                     Cost = Cost.PadRight(50)
                     Cost = Cost.Substring(0, 50)
-                    dgv.Rows(i - 2).Cells("CostCenter").Value = Cost.Trim
+                    dgv.Rows(r).Cells("CostCenter").Value = Cost.Trim
                 Else
-                    dgv.Rows(i - 2).Cells("CostCenter").Value = "MAIN"
+                    dgv.Rows(r).Cells("CostCenter").Value = "MAIN"
                 End If
 
                 If Not range.Cells(i, Pak).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("Pack").Value = range.Cells(i, Pak).Value2.ToString
+                    dgv.Rows(r).Cells("Pack").Value = range.Cells(i, Pak).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("Pack").Value = "1"
+                    dgv.Rows(r).Cells("Pack").Value = "1"
                 End If
 
                 If Not range.Cells(i, SUN).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("SalesUnit").Value = range.Cells(i, SUN).Value2.ToString
+                    dgv.Rows(r).Cells("SalesUnit").Value = range.Cells(i, SUN).Value2.ToString
                 Else
-                    dgv.Rows(i - 2).Cells("SalesUnit").Value = "BASIC"
+                    dgv.Rows(r).Cells("SalesUnit").Value = "BASIC"
                 End If
 
                 If Not range.Cells(i, Des).Value2 Is Nothing Then
-                    dgv.Rows(i - 2).Cells("Description").Value = range.Cells(i, Des).Value2.ToString
+                    dgv.Rows(r).Cells("Description").Value = range.Cells(i, Des).Value2.ToString
                 End If
             Next
 
@@ -402,22 +400,22 @@ Public Class DataMigration
         For i As Integer = 2 To row
             pb.Value = pb.Value + 1
             If Not range.Cells(i, 1).Value2 Is Nothing Then
-                dgv1.Rows.Add()
-                dgv1.Rows(i - 2).Cells("SlNo1").Value = i - 1
+                Dim r As Integer = dgv1.Rows.Add()
+                dgv1.Rows(r).Cells("SlNo1").Value = i - 1
 
                 Dim Name As String = range.Cells(i, LNa).Value2.ToString
                 Name = Name.PadRight(50)
                 Name = Name.Substring(0, 50)
-                dgv1.Rows(i - 2).Cells("LedgerName").Value = Name.Trim
+                dgv1.Rows(r).Cells("LedgerName").Value = Name.Trim
 
                 If Not range.Cells(i, ANa).Value2 Is Nothing Then
                     Dim AliasNa As String = range.Cells(i, ANa).Value2.ToString
                     AliasNa = AliasNa.PadRight(100)
                     AliasNa = AliasNa.Substring(0, 100)
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = AliasNa.Trim
+                    dgv1.Rows(r).Cells("AliasName").Value = AliasNa.Trim
                 Else
                     ' A blank alias falls back to the trimmed ledger name.
-                    dgv1.Rows(i - 2).Cells("AliasName").Value = dgv1.Rows(i - 2).Cells("LedgerName").Value
+                    dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value
                 End If
                 ' A choice other than <NA> overrides the sheet column for every row. With <NA> and
                 ' an empty cell, AccountGroup is left unset.
@@ -426,56 +424,56 @@ Public Class DataMigration
                         Dim AGro As String = range.Cells(i, AGr).Value2.ToString
                         AGro = AGro.PadRight(50)
                         AGro = AGro.Substring(0, 50)
-                        dgv1.Rows(i - 2).Cells("AccountGroup").Value = AGro.Trim
+                        dgv1.Rows(r).Cells("AccountGroup").Value = AGro.Trim
                     End If
                 Else
-                    dgv1.Rows(i - 2).Cells("AccountGroup").Value = cboAccountGroup.Text
+                    dgv1.Rows(r).Cells("AccountGroup").Value = cboAccountGroup.Text
                 End If
                 ' With <NA>, a blank sheet cell falls back to "Cr", so Type is always filled.
                 If cboDrCr.Text = "<NA>" Then
                     If Not range.Cells(i, 4).Value2 Is Nothing Then
-                        dgv1.Rows(i - 2).Cells("Type").Value = range.Cells(i, 4).Value2.ToString
+                        dgv1.Rows(r).Cells("Type").Value = range.Cells(i, 4).Value2.ToString
                     Else
-                        dgv1.Rows(i - 2).Cells("Type").Value = "Cr"
+                        dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
 
                 Else
-                    dgv1.Rows(i - 2).Cells("Type").Value = cboDrCr.Text
+                    dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
                 If Not range.Cells(i, 5).Value2 Is Nothing Then
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = range.Cells(i, 5).Value2.ToString
+                    dgv1.Rows(r).Cells("OpBalance").Value = range.Cells(i, 5).Value2.ToString
                 Else
-                    dgv1.Rows(i - 2).Cells("OpBalance").Value = 0
+                    dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
                 If Not range.Cells(i, 6).Value2 Is Nothing Then
                     Dim TaxRegNo As String = range.Cells(i, 6).Value2.ToString
                     TaxRegNo = TaxRegNo.PadRight(20)
                     TaxRegNo = TaxRegNo.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("TaxRegNo").Value = TaxRegNo.Trim
+                    dgv1.Rows(r).Cells("TaxRegNo").Value = TaxRegNo.Trim
                 End If
                 If Not range.Cells(i, 7).Value2 Is Nothing Then
                     Dim Add As String = range.Cells(i, 7).Value2.ToString
                     Add = Add.PadRight(200)
                     Add = Add.Substring(0, 200)
-                    dgv1.Rows(i - 2).Cells("Address").Value = Add.Trim
+                    dgv1.Rows(r).Cells("Address").Value = Add.Trim
                 End If
                 If Not range.Cells(i, 8).Value2 Is Nothing Then
                     Dim Mob As String = range.Cells(i, 8).Value2.ToString
                     Mob = Mob.PadRight(20)
                     Mob = Mob.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("MobileNo").Value = Mob.Trim
+                    dgv1.Rows(r).Cells("MobileNo").Value = Mob.Trim
                 End If
                 If Not range.Cells(i, 9).Value2 Is Nothing Then
                     Dim PhNo As String = range.Cells(i, 9).Value2.ToString
                     PhNo = PhNo.PadRight(20)
                     PhNo = PhNo.Substring(0, 20)
-                    dgv1.Rows(i - 2).Cells("PhoneNo").Value = PhNo.Trim
+                    dgv1.Rows(r).Cells("PhoneNo").Value = PhNo.Trim
                 End If
                 If Not range.Cells(i, 10).Value2 Is Nothing Then
                     Dim Mail As String = range.Cells(i, 10).Value2.ToString
                     Mail = Mail.PadRight(30)
                     Mail = Mail.Substring(0, 30)
-                    dgv1.Rows(i - 2).Cells("EmailId").Value = Mail.Trim
+                    dgv1.Rows(r).Cells("EmailId").Value = Mail.Trim
                 End If
             End If
         Next
@@ -660,23 +658,23 @@ Public Class DataMigration
         For i As Integer = 2 To row
             pb.Value = pb.Value + 1
             If Not range.Cells(i, 1).Value2 Is Nothing Then
-                dgv2.Rows.Add()
-                dgv2.Rows(i - 2).Cells("SlNo2").Value = i - 1
+                Dim r As Integer = dgv2.Rows.Add()
+                dgv2.Rows(r).Cells("SlNo2").Value = i - 1
 
                 Dim Name As String = range.Cells(i, 1).Value2.ToString
                 Name = Name.PadRight(50)
                 Name = Name.Substring(0, 50)
-                dgv2.Rows(i - 2).Cells("AccountGroup1").Value = Name.Trim
+                dgv2.Rows(r).Cells("AccountGroup1").Value = Name.Trim
                 If cboBaseGroup.Text = "<NA>" Then
                     If Not range.Cells(i, 2).Value2 Is Nothing Then
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = range.Cells(i, 2).Value2.ToString
+                        dgv2.Rows(r).Cells("BaseGroup").Value = range.Cells(i, 2).Value2.ToString
                     Else
                         ' With the combo at <NA> and no sheet value, "<NA>" is stored, and export
                         ' then skips the row.
-                        dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                        dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                     End If
                 Else
-                    dgv2.Rows(i - 2).Cells("BaseGroup").Value = cboBaseGroup.Text
+                    dgv2.Rows(r).Cells("BaseGroup").Value = cboBaseGroup.Text
                 End If
             End If
         Next

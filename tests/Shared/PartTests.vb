@@ -66,7 +66,7 @@ Public MustInherit Class PartTests
     Public Sub LoadGroupsTakesTheSheetOrTheChosenBaseGroup()
         Using h As New Harness(Setup, Prefix)
             Assert.Empty(h.Load("btnLoad2", Workbook))
-            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "3|Office Expenses|Indirect Expense", "4|Sundry Debtors Kerala|Current Asset"},
+            Assert.Equal({"1|Sundry Debtors Kerala|Current Asset", "2|No Base|<NA>", "4|Office Expenses|Indirect Expense", "5|Sundry Debtors Kerala|Current Asset"},
                          h.Cells("dgv2", "SlNo2", "AccountGroup1", "BaseGroup"))
             h.Find(Of ComboBox)("cboBaseGroup").Text = "Fixed Asset"
             Assert.Empty(h.Click("btnLoad2"))
