@@ -375,9 +375,9 @@ Public Class DataMigration
                             AndAlso Trim(dgv.Rows(i).Cells("ExpDate").Value) <> "" Then
                             ' PValue is PRate times SOH, for example 12.5 × 40 = 500. RefId and
                             ' ItemID both take the item ID, and BatchId is 0. The date is inserted
-                            ' as the text form of dtpDate under the current culture.
+                            ' in ISO 8601 form, which the server reads the same in any culture.
                             strQry = "INSERT INTO [tblStockHistory]([StockHisId],[ParentVoucher],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate],[MRP],[CostCenterId],[VchTypeID],[PValue],[ExpDate]) " & _
-                            " VALUES (" & iUID & ",'Opening','Opening','" & dtpDate.Value.Date & "'," & iItemID & "," & iItemID & ",0,'MB','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & _
+                            " VALUES (" & iUID & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & iItemID & "," & iItemID & ",0,'MB','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & _
                             Val(dgv.Rows(i).Cells("SOH").Value) & ",0" & ",0,0," & _
                             Val(dgv.Rows(i).Cells("PRate").Value) & "," & _
                             Val(dgv.Rows(i).Cells("SRate").Value) & "," & _
@@ -647,10 +647,10 @@ Public Class DataMigration
                                     strDr = "[AmountC]"
                                     strCr = "[AmountD]"
                                 End If
-                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strDr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & iDr & ",'Dr'," & iCr & ",'" & Replace(sParticulars1, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
+                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strDr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iDr & ",'Dr'," & iCr & ",'" & Replace(sParticulars1, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
                                 oDb.ExecuteQuery(strSQL)
                                 iUID += 1
-                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strCr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & iCr & ",'Cr'," & iDr & ",'" & Replace(sParticulars, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
+                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strCr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iCr & ",'Cr'," & iDr & ",'" & Replace(sParticulars, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
                                 oDb.ExecuteQuery(strSQL)
                                 iUID += 1
                                 Application.DoEvents()

@@ -330,7 +330,7 @@ Public Class DataMigration
 
                         strQry = "INSERT INTO [tblStockHistory]([StockHisId],[ParentVoucher],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut]," & _
                              "[PRate],[SRate],[CRate],[MRP],[CostCenterId],[VchTypeID],[PValue],[Size]) " & _
-                             " VALUES (" & intStockHistId & ",'Opening','Opening','" & dtpDate.Value.Date & "'," & ItemId & "," & ItemId & ",0,'" & CBT & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(nQtyIn) & "," & Math.Abs(nQtyOut) & ",0,0,"
+                             " VALUES (" & intStockHistId & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemId & "," & ItemId & ",0,'" & CBT & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(nQtyIn) & "," & Math.Abs(nQtyOut) & ",0,0,"
                         strQry = strQry & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & CCId & ",0," & (Val(dgv.Rows(i).Cells("PRate").Value) * Val(dgv.Rows(i).Cells("SOH").Value)) & ",'" & Replace(dgv.Rows(i).Cells("Size").Value, "'", "''") & "')"
                         obj.ExecuteQuery(strQry)
                         intStockHistId = intStockHistId + 1
@@ -556,7 +556,7 @@ Public Class DataMigration
                                          " ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars]," & _
                                          "[Particulars1]," & strAmount1 & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration]," & _
                                          "[Particulars2],[BillNarration]) " & _
-                                         "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & _
+                                         "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & _
                                           Acid1 & ",'Dr'," & lid1 & ",'" & Replace(Particular12, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
                                           Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & LedgerId & ",0," & CCId & ",0,0,1,'','','')"
                                 obj.ExecuteQuery(strQry)
@@ -565,7 +565,7 @@ Public Class DataMigration
                                          " ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars]," & _
                                          "[Particulars1]," & strAmount2 & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration]," & _
                                          "[Particulars2],[BillNarration]) " & _
-                                         "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & _
+                                         "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & _
                                           lid1 & ",'Cr'," & Acid1 & ",'" & Replace(Particular11, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
                                           Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & LedgerId & ",0," & CCId & ",0,0,1,'','','')"
                                 obj.ExecuteQuery(strQry)

@@ -242,7 +242,7 @@ Public Class DataMigration
                     ' date.
                     Barcode = "INSERT INTO [tblStockHistory]([StockHisId],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut]," & _
                           "[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate]) " & _
-                    " VALUES (" & StockHisId & ",'Opening','" & dtpDate.Value.Date & "'," & ItemID & "," & ItemID & ",0,'" & BatchType & "','" & SqlText(dgv.Rows(i).Cells("BatchCode").Value) & "'," & Val(dgv.Rows(i).Cells("SOH").Value) & ",0" & _
+                    " VALUES (" & StockHisId & ",'Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemID & "," & ItemID & ",0,'" & BatchType & "','" & SqlText(dgv.Rows(i).Cells("BatchCode").Value) & "'," & Val(dgv.Rows(i).Cells("SOH").Value) & ",0" & _
                     ",0,0," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & ")"
                     Conn.ExecuteQuery(Barcode)
                 End If
@@ -449,7 +449,7 @@ Public Class DataMigration
         End If
         Dim AID As Integer = Con.GetMaxID("[AccountID]", "[tblAccounts]")
         Qry = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AD & ",[VchId],[Set]) VALUES(" & AID & ",'','OpeningBalance','" & _
-        dtpDate.Value.Date & "'," & LID & ",'Dr'," & CID & ",'" & SqlText(PartC) & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
+        dtpDate.Value.Date.ToString("s") & "'," & LID & ",'Dr'," & CID & ",'" & SqlText(PartC) & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
         ' VoucherInsert ends True when either insert's ExecuteQuery result is 0.
         If Con.ExecuteQuery(Qry) = 0 Then
             VoucherInsert = True
@@ -458,7 +458,7 @@ Public Class DataMigration
         ' second row gets its own AccountID.
         AID = Con.GetMaxID("[AccountID]", "[tblAccounts]")
         Qry = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AC & ",[VchId],[Set]) VALUES(" & AID & ",'','OpeningBalance','" & _
-     dtpDate.Value.Date & "'," & CID & ",'Cr'," & LID & ",'" & Part & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
+     dtpDate.Value.Date.ToString("s") & "'," & CID & ",'Cr'," & LID & ",'" & Part & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
         If Con.ExecuteQuery(Qry) = 0 Then
             VoucherInsert = True
         End If

@@ -364,11 +364,10 @@ Public Class DataMigration
                     If Val(dgv.Rows(i).Cells("SOH").Value) < 0 Then
                         OutQty = Val(dgv.Rows(i).Cells("SOH").Value)
                     End If
-                    ' The date is written as text in the current culture's short date format, so
-                    ' the database must accept that format. RefId and ItemID both carry the item
-                    ' ID, and BatchId is always 0.
+                    ' The date is written as ISO 8601 text, which the database reads the same in
+                    ' any culture. RefId and ItemID both carry the item ID, and BatchId is always 0.
                     sqlItem = "INSERT INTO [tblStockHistory]([StockHisId],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate],[MRP],[PValue]) " & _
-                               " VALUES (" & StockHisID & ",'Opening','" & dtpDate.Value.Date & "'," & ItemID & "," & ItemID & ",0,'" & BatchType & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(QtyIN) & "," & Math.Abs(OutQty) & ",0,0," & _
+                               " VALUES (" & StockHisID & ",'Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemID & "," & ItemID & ",0,'" & BatchType & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(QtyIN) & "," & Math.Abs(OutQty) & ",0,0," & _
                                Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) * Val(dgv.Rows(i).Cells("SOH").Value) & ")"
                     cn.ExecuteQuery(sqlItem) : StockHisID += 1 : Application.DoEvents()
                 End If
@@ -573,12 +572,12 @@ Public Class DataMigration
                                 End If
                                 ' VchId is the new ledger's ID, which ties the two opening rows to
                                 ' it. AccountID advances by two per ledger.
-                                sqlAccount = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AmountDr & ",[VchId],[Set],[SalesManID],[Narration],[Particulars2]) VALUES(" & AccountID & ",'" & "" & "','" & "OpeningBalance" & "','" & dtpDate.Value.Date & "'," & DrLedger & ",'Dr'," & CrLedger & ",'" & Replace(Particulars1, "'", "''") & "','" & Replace(LedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & MaxLedgerID & ",0,1,'','')"
+                                sqlAccount = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AmountDr & ",[VchId],[Set],[SalesManID],[Narration],[Particulars2]) VALUES(" & AccountID & ",'" & "" & "','" & "OpeningBalance" & "','" & dtpDate.Value.Date.ToString("s") & "'," & DrLedger & ",'Dr'," & CrLedger & ",'" & Replace(Particulars1, "'", "''") & "','" & Replace(LedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & MaxLedgerID & ",0,1,'','')"
                                 'Execute Sql for Dr Side
                                 cn.ExecuteQuery(sqlAccount) : AccountID += 1
 
                                 'Prepare for Credit Side
-                                sqlAccount = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AmountCr & ",[VchId],[Set],[SalesManID],[Narration],[Particulars2]) VALUES(" & AccountID & ",'" & "" & "','" & "OpeningBalance" & "','" & dtpDate.Value.Date & "'," & CrLedger & ",'Cr'," & DrLedger & ",'" & Particulars & "','" & Replace(LedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & MaxLedgerID & ",0,1,'','')"
+                                sqlAccount = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AmountCr & ",[VchId],[Set],[SalesManID],[Narration],[Particulars2]) VALUES(" & AccountID & ",'" & "" & "','" & "OpeningBalance" & "','" & dtpDate.Value.Date.ToString("s") & "'," & CrLedger & ",'Cr'," & DrLedger & ",'" & Particulars & "','" & Replace(LedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & MaxLedgerID & ",0,1,'','')"
                                 'Execute Sql for Cr Side
                                 cn.ExecuteQuery(sqlAccount) : AccountID += 1
 

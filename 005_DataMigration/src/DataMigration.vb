@@ -333,7 +333,7 @@ Public Class DataMigration
 
                     Dim StockId As Integer = clsDB.GetMaxID("[StockHisId]", "[tblStockHistory]")
                     sSql = "INSERT INTO [tblStockHistory]([StockHisId],[ParentVoucher],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate],[MRP],[CostCenterId],[VchTypeID],[PValue]) " & _
-                    " VALUES (" & StockId & ",'Opening','Opening','" & dtpDate.Value.Date & "'," & ItemId & "," & ItemId & ",0,'" & BatchType & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," + _
+                    " VALUES (" & StockId & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemId & "," & ItemId & ",0,'" & BatchType & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," + _
                                             "" & Val(dgv.Rows(i).Cells("SOH").Value) & "" + _
                                             ",0" + _
                                             ",0,0," + _
@@ -589,13 +589,13 @@ Public Class DataMigration
             CrAmoutH = "[AmountD]"
         End If
         Dim AcountId As Integer = clsDB.GetMaxID("[AccountID]", "[tblAccounts]")
-        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & DrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & OpId & ",'Dr'," & Id1 & ",'" & Replace(ParticularsC, "'", "''") & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
+        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & DrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & OpId & ",'Dr'," & Id1 & ",'" & Replace(ParticularsC, "'", "''") & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
         If clsDB.ExecuteQuery(sSql) = 0 Then
             VoucherInsert = True
         End If
 
         AcountId = clsDB.GetMaxID("[AccountID]", "[tblAccounts]")
-        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & CrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date & "'," & Id1 & ",'Cr'," & OpId & ",'" & ParticularsD & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
+        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & CrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & Id1 & ",'Cr'," & OpId & ",'" & ParticularsD & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
         If clsDB.ExecuteQuery(sSql) = 0 Then
             VoucherInsert = True
         End If

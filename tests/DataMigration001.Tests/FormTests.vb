@@ -44,6 +44,7 @@ Public Class FormTests
     Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
         Using h As New Harness(Setup, Prefix)
             h.Load("btnLoad", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({Done}, h.Click("btnExport"))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
             Dim code As String = LongCode.Substring(0, 50)
@@ -64,7 +65,7 @@ Public Class FormTests
             ' A004's unit and sale unit BOX are found, not made again.
             Assert.Equal({"2|BOX", "3|STRIP"}, h.Rows("SELECT [UnitId],[Unit] FROM [tblUnit] WHERE [UnitId] > 1 ORDER BY [UnitId]"))
             ' Stock needs a batch code and an expiry date: A004 has none.
-            Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/01/2026 00:00:00", "2|5|MB|B001|2|1|2|1|31/12/2027|04/01/2026 00:00:00"},
+            Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/15/2026 00:00:00", "2|5|MB|B001|2|1|2|1|31/12/2027|04/15/2026 00:00:00"},
                          h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[PRate],[PValue],[CostCenterId],[ExpDate],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
         End Using
     End Sub
@@ -75,6 +76,7 @@ Public Class FormTests
             h.Load("btnLoad2", Workbook)
             h.Click("btnExport2")
             h.Load("btnLoad1", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({Done}, h.Click("btnExport1"))
             Assert.Equal(0, h.Grid("dgv1").Rows.Count)
             ' Customer differs from group CUSTOMER only in case, which SQL Server ignores.
@@ -86,9 +88,9 @@ Public Class FormTests
                          h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[AreaID],[Area],[State],[CostCenterIds] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
             Assert.Equal({"2|NORTH"}, h.Rows("SELECT [AreaID],[Area] FROM [tblArea] WHERE [AreaID] > 1"))
             Assert.Equal({"2|BRANCH"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
-            Assert.Equal({"1|1|Dr|2||500|2|1|04/01/2026 00:00:00", "2|2|Cr|1|500||2|1|04/01/2026 00:00:00",
-                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00",
-                          "5|1|Dr|6||150|6|1|04/01/2026 00:00:00", "6|6|Cr|1|150||6|1|04/01/2026 00:00:00"},
+            Assert.Equal({"1|1|Dr|2||500|2|1|04/15/2026 00:00:00", "2|2|Cr|1|500||2|1|04/15/2026 00:00:00",
+                          "3|1|Dr|3|250||3|2|04/15/2026 00:00:00", "4|3|Cr|1||250|3|2|04/15/2026 00:00:00",
+                          "5|1|Dr|6||150|6|1|04/15/2026 00:00:00", "6|6|Cr|1|150||6|1|04/15/2026 00:00:00"},
                          h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[CostCenterId],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub

@@ -49,6 +49,7 @@ Public Class FormTests
     Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
         Using h As New Harness(Setup, Prefix)
             h.Load("btnLoad", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({"Batchcode already exist;Skip this Item", "Batchcode already exist;Skip this Item", Done}, h.Click("btnExport"))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
             ' A004's category Tablets is found as TABLETS: case is ignored.
@@ -63,7 +64,7 @@ Public Class FormTests
             Assert.Equal({"2|3004|12|12|6|6|1"}, h.Rows("SELECT [HSNId],[HSNCode],[GSTPer],[IGSTPer],[CGSTPer],[SGSTPer],[CessPer] FROM [tblHSN] WHERE [HSNId] > 1"))
             Assert.Equal({"2|SHOP"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
             Assert.Equal({"2|L"}, h.Rows("SELECT [SizeId],[Size] FROM [tblSize] WHERE [SizeId] > 1"))
-            Assert.Equal({"1|1|MNF|B001|40|0|10|400|2|L|04/01/2026 00:00:00", "2|4|WS|W001|0|3|5|-15|1|<NA>|04/01/2026 00:00:00"},
+            Assert.Equal({"1|1|MNF|B001|40|0|10|400|2|L|04/15/2026 00:00:00", "2|4|WS|W001|0|3|5|-15|1|<NA>|04/15/2026 00:00:00"},
                          h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[PValue],[CostCenterId],[Size],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
         End Using
     End Sub
@@ -110,6 +111,7 @@ Public Class FormTests
             h.Load("btnLoad2", Workbook)
             h.Click("btnExport2")
             h.Load("btnLoad1", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({Done}, h.Click("btnExport1"))
             Assert.Equal(0, h.Grid("dgv1").Rows.Count)
             ' Customer differs from group CUSTOMER only in case, which SQL Server ignores.
@@ -121,9 +123,9 @@ Public Class FormTests
                          h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[AreaID],[Area],[State],[CostCenterIds] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
             Assert.Equal({"2|NORTH"}, h.Rows("SELECT [AreaID],[Area] FROM [tblArea] WHERE [AreaID] > 1"))
             Assert.Equal({"2|BRANCH"}, h.Rows("SELECT [CostCenterId],[CostCenter] FROM [tblCostCenter] WHERE [CostCenterId] > 1"))
-            Assert.Equal({"1|1|Dr|2||500|2|1|04/01/2026 00:00:00", "2|2|Cr|1|500||2|1|04/01/2026 00:00:00",
-                          "3|1|Dr|3|250||3|2|04/01/2026 00:00:00", "4|3|Cr|1||250|3|2|04/01/2026 00:00:00",
-                          "5|1|Dr|6||150|6|1|04/01/2026 00:00:00", "6|6|Cr|1|150||6|1|04/01/2026 00:00:00"},
+            Assert.Equal({"1|1|Dr|2||500|2|1|04/15/2026 00:00:00", "2|2|Cr|1|500||2|1|04/15/2026 00:00:00",
+                          "3|1|Dr|3|250||3|2|04/15/2026 00:00:00", "4|3|Cr|1||250|3|2|04/15/2026 00:00:00",
+                          "5|1|Dr|6||150|6|1|04/15/2026 00:00:00", "6|6|Cr|1|150||6|1|04/15/2026 00:00:00"},
                          h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[CostCenterId],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub

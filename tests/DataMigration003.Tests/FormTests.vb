@@ -41,6 +41,7 @@ Public Class FormTests
     Public Sub ExportItemsWritesItemsBatchesLookupsAndStock()
         Using h As New Harness(Setup, Prefix)
             h.Load("btnLoad", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({"Batchcode already Exist,skip this item", Done}, h.Click("btnExport"))
             Assert.Equal(0, h.Grid("dgv").Rows.Count)
             Dim code As String = LongCode.Substring(0, 50)
@@ -55,7 +56,7 @@ Public Class FormTests
             Assert.Equal({"1|<NONE>", "2|FOOD"}, h.Rows("SELECT [CategoryID],[Category] FROM [tblCategories] ORDER BY [CategoryID]"))
             Assert.Equal({"1|<NONE>", "2|AL SAFA"}, h.Rows("SELECT [MnfId],[Mnf] FROM [tblMnf] ORDER BY [MnfId]"))
             ' Only a positive stock is written: A004's -2 is not.
-            Assert.Equal({"1|1|MNF|B001|20|0|80|120|04/01/2026 00:00:00"}, h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[SRate],[VchDate] FROM [tblStockHistory]"))
+            Assert.Equal({"1|1|MNF|B001|20|0|80|120|04/15/2026 00:00:00"}, h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[QtyOut],[PRate],[SRate],[VchDate] FROM [tblStockHistory]"))
         End Using
     End Sub
 
@@ -65,6 +66,7 @@ Public Class FormTests
             h.Load("btnLoad2", Workbook)
             h.Click("btnExport2")
             h.Load("btnLoad1", Workbook)
+            h.DayFirst(#4/15/2026#)
             Assert.Equal({Done}, h.Click("btnExport1"))
             Assert.Equal(0, h.Grid("dgv1").Rows.Count)
             ' Customer differs from group CUSTOMER only in case, which SQL Server ignores.
@@ -75,9 +77,9 @@ Public Class FormTests
                           "6|LOWER CASE BUYER|LOWER CASE BUYER|10|Customer|Dr|150||Kerala - 32"},
                          h.Rows("SELECT [LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[TRN],[State] FROM [tblLedger] WHERE [LedgerID] > 1 ORDER BY [LedgerID]"))
             ' Each opening balance is posted against ledger 1, OPENING BALANCE.
-            Assert.Equal({"1|1|Dr|2||500|2|To Ravi Stores|04/01/2026 00:00:00", "2|2|Cr|1|500||2|Opening Balance|04/01/2026 00:00:00",
-                          "3|1|Dr|3|250||3|To Kumar Agencies|04/01/2026 00:00:00", "4|3|Cr|1||250|3|Opening Balance|04/01/2026 00:00:00",
-                          "5|1|Dr|6||150|6|To Lower Case Buyer|04/01/2026 00:00:00", "6|6|Cr|1|150||6|Opening Balance|04/01/2026 00:00:00"},
+            Assert.Equal({"1|1|Dr|2||500|2|To Ravi Stores|04/15/2026 00:00:00", "2|2|Cr|1|500||2|Opening Balance|04/15/2026 00:00:00",
+                          "3|1|Dr|3|250||3|To Kumar Agencies|04/15/2026 00:00:00", "4|3|Cr|1||250|3|Opening Balance|04/15/2026 00:00:00",
+                          "5|1|Dr|6||150|6|To Lower Case Buyer|04/15/2026 00:00:00", "6|6|Cr|1|150||6|Opening Balance|04/15/2026 00:00:00"},
                          h.Rows("SELECT [AccountID],[DrLID],[DrCr],[CrLID],[AmountD],[AmountC],[VchId],[Particulars],[TrDate] FROM [tblAccounts] ORDER BY [AccountID]"))
         End Using
     End Sub

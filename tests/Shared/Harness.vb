@@ -17,6 +17,7 @@ Public NotInheritable Class Harness
     Private ReadOnly Server As SqlServer.TdsServer
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
     Private WithEvents Closer As New Timer With {.Interval = 50}
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
     ''' <summary>
     ''' The setup database lists companies DEMO and TWO; each has its company database with its
@@ -86,6 +87,15 @@ Public NotInheritable Class Harness
         Return e.Handled
     End Function
 
+    ''' <summary>
+    ''' Sets the opening date and, for the rest of the test, a day-first date format (en-GB), as on
+    ''' a machine whose short date reads 15/04/2026.
+    ''' </summary>
+    Public Sub DayFirst(ByVal opening As Date)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Find(Of DateTimePicker)("dtpDate").Value = opening
+    End Sub
+
     ''' <summary>Sets the path box and clicks a Load button.</summary>
     Public Function Load(ByVal button As String, ByVal workbook As String) As List(Of String)
         Find(Of TextBox)("txtPath").Text = workbook
@@ -146,6 +156,7 @@ Public NotInheritable Class Harness
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Closer.Stop()
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
         Form.Dispose()
         Server.Stop()
         SqlConnection.ClearAllPools()
