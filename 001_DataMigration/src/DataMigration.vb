@@ -263,9 +263,10 @@ Public Class DataMigration
                 Dim strBatchCode As String = dgv.Rows(i).Cells("BatchCode").Value
                 Dim bIsBatchDuplicate As Boolean = False
                 ' A blank batch cell leaves Nothing, which VB string comparison treats as equal to
-                ' "", so no batch row is made.
+                ' "", so no batch row is made. A code already in tblBatch, for this item or another,
+                ' skips the row, so exporting the sheet again writes no second batch or stock.
                 If strBatchCode <> "" Then
-                    If oDb.isBatchDupicate(iItemID, dgv.Rows(i).Cells("BatchCode").Value) = False Then
+                    If oDb.isBatchDupicate(iItemID, dgv.Rows(i).Cells("BatchCode").Value) = False AndAlso oDb.GetBatchID(strBatchCode) = 0 Then
                         Dim iBatID As Integer = oDb.GetMaxID("BatchId", "tblBatch")
 
                         ' The cost rate is taken from the purchase rate. The expiry date is stored
@@ -273,6 +274,8 @@ Public Class DataMigration
                         strQry = "INSERT INTO [tblBatch] ([BatchId],[BatchType],[AN],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[Active],[ItemCode],[ItemName],[Rack],[iActive],[CRatio],[ExpDate]) VALUES (" & iBatID & ",'MB',0,'" & Replace(strBatchCode, "'", "''") & "'," & iItemID & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & ",'True','" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "','0','True'," & Val(dgv.Rows(i).Cells("CRatio").Value) & ",'" & Replace(dgv.Rows(i).Cells("ExpDate").Value, "'", "''") & "')"
                         oDb.ExecuteQuery(strQry)
 
+                    Else
+                        bIsBatchDuplicate = True
                     End If
                 End If
                 If bIsBatchDuplicate = False Then
@@ -357,8 +360,8 @@ Public Class DataMigration
                         oDb.ExecuteQuery(strQry)
                     End If
                     ' The item insert runs only for a code not yet in tblItemMaster. An existing
-                    ' item is not updated, but its batch and opening stock are still written
-                    ' against the ID found.
+                    ' item is not updated, but a new batch and its opening stock are still
+                    ' written against the ID found.
                     strQry = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[CRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[ItemType],[ROL],[Rack],[Unit],[MnfID],[Mnf],[SIncl],[PIncl],[Active],[Expiry],[SaleUnit],[CRatio],[PRS],[Composition]) VALUES(" & iItemID & ",'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & iCatID & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & iHID1 & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & gtIGST & "," & gtCGST & "," & gtSGST & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",'STOCK ITEM'" & ",0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & iMnfID & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','True','False','True','True','" & Replace(dgv.Rows(i).Cells("SaleUnit").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("CRatio").Value) & ",'False','" & Replace(dgv.Rows(i).Cells("Composition").Value, "'", "''") & "')"
                     If bIsItemExists = False Then
                         oDb.Execute(strQry)

@@ -52,10 +52,9 @@ Public Class FormTests
             Assert.Equal({"1|A001|Paracetamol 500|2|TABLETS|15|12.5|10|2|3004|12|6|6|1|BOX|2|CIPLA|STRIP|10|Paracetamol IP",
                           "2|A002|A002|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
                           "3|" & code & "|" & code & "|1|<NONE>|0|0|0|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|",
-                          "4|A004|Dolo|2|Tablets|7|6|5|1|<NONE>|0|0|0|0|BOX|1|<NONE>|BOX|1|",
-                          "5|A005|Other|1|<NONE>|1|1|1|1|<NONE>|0|0|0|0|NOS|1|<NONE>|NOS|1|"},
+                          "4|A004|Dolo|2|Tablets|7|6|5|1|<NONE>|0|0|0|0|BOX|1|<NONE>|BOX|1|"},
                          h.Rows("SELECT [ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[Unit],[MnfID],[Mnf],[SaleUnit],[CRatio],[Composition] FROM [tblItemMaster] ORDER BY [ItemID]"))
-            ' B001 belongs to A001, so A005 gets no batch row of its own.
+            ' B001 belongs to A001, so A005 is skipped: no item, batch or stock of its own.
             Assert.Equal({"1|MB|B001|1|10|10|12.5|15|10|31/12/2027", "2|MB|B002|4|5|5|6|7|1|"},
                          h.Rows("SELECT [BatchId],[BatchType],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[CRatio],[ExpDate] FROM [tblBatch] ORDER BY [BatchId]"))
             Assert.Equal({"2|TABLETS"}, h.Rows("SELECT [CategoryID],[Category] FROM [tblCategories] WHERE [CategoryID] > 1"))
@@ -65,8 +64,12 @@ Public Class FormTests
             ' A004's unit and sale unit BOX are found, not made again.
             Assert.Equal({"2|BOX", "3|STRIP"}, h.Rows("SELECT [UnitId],[Unit] FROM [tblUnit] WHERE [UnitId] > 1 ORDER BY [UnitId]"))
             ' Stock needs a batch code and an expiry date: A004 has none.
-            Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/15/2026 00:00:00", "2|5|MB|B001|2|1|2|1|31/12/2027|04/15/2026 00:00:00"},
+            Assert.Equal({"1|1|MB|B001|40|10|400|2|31/12/2027|04/15/2026 00:00:00"},
                          h.Rows("SELECT [StockHisId],[ItemID],[BatchType],[BatchCode],[QtyIN],[PRate],[PValue],[CostCenterId],[ExpDate],[VchDate] FROM [tblStockHistory] ORDER BY [StockHisId]"))
+            ' Exporting the sheet again finds every batch code: no second batch or stock row.
+            h.Load("btnLoad", Workbook)
+            Assert.Equal({Done}, h.Click("btnExport"))
+            Assert.Equal({"2|1"}, h.Rows("SELECT (SELECT COUNT(*) FROM [tblBatch]), (SELECT COUNT(*) FROM [tblStockHistory])"))
         End Using
     End Sub
 
