@@ -10,7 +10,7 @@ Public Class clsServerConnect
     Public Sub New()
 
         ' Uses ServerName as it stands; this class has no fallback when it is blank.
-        Connect = New SqlConnection("Data Source=" & ServerName & ";User ID=sa;Password=YOUR_PASSWORD")
+        Connect = New SqlConnection("Data Source=" & ServerName & ";User ID=" & UserID & ";Password=" & Password)
 
         OpenConnection()
     End Sub

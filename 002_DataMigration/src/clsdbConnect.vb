@@ -24,7 +24,7 @@ Public Class clsdbConnect
             DataSource = ServerName
         End If
 
-        cn = New SqlConnection("Data Source=" & DataSource & ";Initial Catalog=" & dbName & ";User ID=sa;Password=YOUR_PASSWORD;Integrated Security=False;Connect Timeout=15;Encrypt=False;Packet Size=4096")
+        cn = New SqlConnection("Data Source=" & DataSource & ";Initial Catalog=" & dbName & ";User ID=" & UserID & ";Password=" & Password & ";Integrated Security=False;Connect Timeout=15;Encrypt=False;Packet Size=4096")
 
         ' The constructor opens the connection at once. A failure here only shows a message box,
         ' so the object is still created.
