@@ -362,7 +362,8 @@ Public Class clsdbConnect
     End Function
     ''' <summary>
     ''' True when the batch code already belongs to a different item. The same code on this ItemID
-    ''' does not count.
+    ''' does not count, and no row found gives False. A failed check shows its message and gives True,
+    ''' so the item is skipped.
     ''' </summary>
     Function isBatchDupicate(ByVal ItemID As Integer, ByVal BatchCode As String) As Boolean
         Try
@@ -373,7 +374,7 @@ Public Class clsdbConnect
             cmd.Parameters.AddWithValue("@BatchCode", If(BatchCode, ""))
             Dim retval As Object
             retval = cmd.ExecuteScalar()
-            If IsDBNull(retval) Then
+            If retval Is Nothing OrElse IsDBNull(retval) Then
                 Return False
             End If
             If retval.ToString = "" Then
@@ -381,7 +382,8 @@ Public Class clsdbConnect
             End If
             Return True
         Catch ex As Exception
-            Return False
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Return True
         End Try
     End Function
     ''' <summary>
