@@ -71,83 +71,83 @@ Public Class DataMigration
                 End If
                 pb.Value = pb.Value + 1
                 lblStatus.Text = i.ToString & "/" & rw.ToString
-                If xlRange.Cells(i, 1).Value2 IsNot Nothing Then
+                If xlRange.Cells(i, ICo).Value2 IsNot Nothing Then
                     Dim r As Integer = dgv.Rows.Add()
                     dgv.Rows(r).Cells("SlNo").Value = i - 1
-                    Dim st1 As String = xlRange.Cells(i, 1).Value2.ToString
+                    Dim st1 As String = xlRange.Cells(i, ICo).Value2.ToString
                     st1 = st1.PadRight(50)
                     st1 = st1.Substring(0, 50)
                     dgv.Rows(r).Cells("ItemCode").Value = st1.Trim
 
-                    If xlRange.Cells(i, 2).Value2 IsNot Nothing Then
-                        Dim st2 As String = xlRange.Cells(i, 2).Value2.ToString
+                    If xlRange.Cells(i, INa).Value2 IsNot Nothing Then
+                        Dim st2 As String = xlRange.Cells(i, INa).Value2.ToString
                         st2 = st2.PadRight(100)
                         st2 = st2.Substring(0, 100)
                         dgv.Rows(r).Cells("ItemName").Value = st2.Trim
                     Else
                         dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value
                     End If
-                    If xlRange.Cells(i, 3).Value2 IsNot Nothing Then
-                        Dim st3 As String = xlRange.Cells(i, 3).Value2.ToString
+                    If xlRange.Cells(i, Cat).Value2 IsNot Nothing Then
+                        Dim st3 As String = xlRange.Cells(i, Cat).Value2.ToString
                         st3 = st3.PadRight(50)
                         st3 = st3.Substring(0, 50)
                         dgv.Rows(r).Cells("Category").Value = st3.Trim
                     Else
                         dgv.Rows(r).Cells("Category").Value = "<NONE>"
                     End If
-                    If xlRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("PRate").Value = xlRange.Cells(i, 4).Value2.ToString
+                    If xlRange.Cells(i, PRat).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("PRate").Value = xlRange.Cells(i, PRat).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("PRate").Value = 0
                     End If
-                    If xlRange.Cells(i, 5).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("SRate").Value = xlRange.Cells(i, 5).Value2.ToString
+                    If xlRange.Cells(i, SRat).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("SRate").Value = xlRange.Cells(i, SRat).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("SRate").Value = 0
                     End If
-                    If xlRange.Cells(i, 6).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("MRP").Value = xlRange.Cells(i, 6).Value2.ToString
+                    If xlRange.Cells(i, MRP1).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("MRP").Value = xlRange.Cells(i, MRP1).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("MRP").Value = 0
                     End If
-                    If xlRange.Cells(i, 7).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("Unit").Value = xlRange.Cells(i, 7).Value2.ToString
+                    If xlRange.Cells(i, Unt).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("Unit").Value = xlRange.Cells(i, Unt).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("Unit").Value = "BASIC"
                     End If
-                    If xlRange.Cells(i, 8).Value2 IsNot Nothing Then
-                        Dim st8 As String = xlRange.Cells(i, 8).Value2.ToString
+                    If xlRange.Cells(i, HSN).Value2 IsNot Nothing Then
+                        Dim st8 As String = xlRange.Cells(i, HSN).Value2.ToString
                         st8 = st8.PadRight(10)
                         st8 = st8.Substring(0, 10)
                         dgv.Rows(r).Cells("HSNCode").Value = st8.Trim
                     Else
                         dgv.Rows(r).Cells("HSNCode").Value = "<NONE>"
                     End If
-                    If xlRange.Cells(i, 9).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("GST").Value = xlRange.Cells(i, 9).Value2.ToString
+                    If xlRange.Cells(i, GPer).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("GST").Value = xlRange.Cells(i, GPer).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("GST").Value = "0"
                     End If
-                    If xlRange.Cells(i, 10).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("Cess").Value = xlRange.Cells(i, 10).Value2.ToString
+                    If xlRange.Cells(i, Ces).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("Cess").Value = xlRange.Cells(i, Ces).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("Cess").Value = "0"
                     End If
-                    If xlRange.Cells(i, 11).Value2 IsNot Nothing Then
-                        Dim st11 As String = xlRange.Cells(i, 11).Value2.ToString
+                    If xlRange.Cells(i, Mnf1).Value2 IsNot Nothing Then
+                        Dim st11 As String = xlRange.Cells(i, Mnf1).Value2.ToString
                         st11 = st11.PadRight(50)
                         st11 = st11.Substring(0, 50)
                         dgv.Rows(r).Cells("MNF").Value = st11.Trim
                     Else
                         dgv.Rows(r).Cells("MNF").Value = "<NONE>"
                     End If
-                    If xlRange.Cells(i, 12).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("SOH").Value = xlRange.Cells(i, 12).Value2.ToString
+                    If xlRange.Cells(i, SOH1).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("SOH").Value = xlRange.Cells(i, SOH1).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("SOH").Value = 0
                     End If
-                    If xlRange.Cells(i, 13).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("BarcodeType").Value = xlRange.Cells(i, 13).Value2.ToString
+                    If xlRange.Cells(i, BCT).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("BarcodeType").Value = xlRange.Cells(i, BCT).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("BarcodeType").Value = 0
                     End If
@@ -162,8 +162,8 @@ Public Class DataMigration
                     End If
 
 
-                    If xlRange.Cells(i, 16).Value2 IsNot Nothing Then
-                        Dim st16 As String = xlRange.Cells(i, 16).Value2.ToString
+                    If xlRange.Cells(i, COC).Value2 IsNot Nothing Then
+                        Dim st16 As String = xlRange.Cells(i, COC).Value2.ToString
                         st16 = st16.PadRight(50)
                         st16 = st16.Substring(0, 50)
                         dgv.Rows(r).Cells("CostCenter").Value = st16.Trim
@@ -381,15 +381,15 @@ Public Class DataMigration
                 Application.DoEvents()
             End If
             pb.Value = pb.Value + 1
-            If xlRange.Cells(i, 1).Value2 IsNot Nothing Then
+            If xlRange.Cells(i, LNa).Value2 IsNot Nothing Then
                 Dim r As Integer = dgv1.Rows.Add()
                 dgv1.Rows(r).Cells("SlNo1").Value = i - 1
-                Dim st1 As String = xlRange.Cells(i, 1).Value2.ToString
+                Dim st1 As String = xlRange.Cells(i, LNa).Value2.ToString
                 st1 = st1.PadRight(50)
                 st1 = st1.Substring(0, 50)
                 dgv1.Rows(r).Cells("LedgerName").Value = st1.Trim
-                If xlRange.Cells(i, 2).Value2 IsNot Nothing Then
-                    Dim st2 As String = xlRange.Cells(i, 2).Value2.ToString
+                If xlRange.Cells(i, ANa).Value2 IsNot Nothing Then
+                    Dim st2 As String = xlRange.Cells(i, ANa).Value2.ToString
                     st2 = st2.PadRight(100)
                     st2 = st2.Substring(0, 100)
                     dgv1.Rows(r).Cells("AliasName").Value = st2.Trim
@@ -397,8 +397,8 @@ Public Class DataMigration
                     dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value
                 End If
                 If cboAccountGroup.Text = "<NA>" Then
-                    If xlRange.Cells(i, 3).Value2 IsNot Nothing Then
-                        Dim st3 As String = xlRange.Cells(i, 3).Value2.ToString
+                    If xlRange.Cells(i, AGr).Value2 IsNot Nothing Then
+                        Dim st3 As String = xlRange.Cells(i, AGr).Value2.ToString
                         st3 = st3.PadRight(50)
                         st3 = st3.Substring(0, 50)
                         dgv1.Rows(r).Cells("AccountGroup").Value = st3.Trim
@@ -408,21 +408,21 @@ Public Class DataMigration
 
                 End If
                 If cboDrCr.Text = "<NA>" Then
-                    If xlRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv1.Rows(r).Cells("Type").Value = xlRange.Cells(i, 4).Value2.ToString
+                    If xlRange.Cells(i, Tpe).Value2 IsNot Nothing Then
+                        dgv1.Rows(r).Cells("Type").Value = xlRange.Cells(i, Tpe).Value2.ToString
                     Else
                         dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
                 Else
                     dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
-                If xlRange.Cells(i, 5).Value2 IsNot Nothing Then
-                    dgv1.Rows(r).Cells("OpBalance").Value = xlRange.Cells(i, 5).Value2.ToString
+                If xlRange.Cells(i, OPB).Value2 IsNot Nothing Then
+                    dgv1.Rows(r).Cells("OpBalance").Value = xlRange.Cells(i, OPB).Value2.ToString
                 Else
                     dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
-                If xlRange.Cells(i, 6).Value2 IsNot Nothing Then
-                    Dim st6 As String = xlRange.Cells(i, 6).Value2.ToString
+                If xlRange.Cells(i, Sta).Value2 IsNot Nothing Then
+                    Dim st6 As String = xlRange.Cells(i, Sta).Value2.ToString
                     st6 = st6.PadRight(30)
                     st6 = st6.Substring(0, 30)
                     dgv1.Rows(r).Cells("State").Value = st6.Trim
@@ -434,46 +434,46 @@ Public Class DataMigration
 
                     End If
                 End If
-                If xlRange.Cells(i, 7).Value2 IsNot Nothing Then
-                    Dim st7 As String = xlRange.Cells(i, 7).Value2.ToString
+                If xlRange.Cells(i, TRN).Value2 IsNot Nothing Then
+                    Dim st7 As String = xlRange.Cells(i, TRN).Value2.ToString
                     st7 = st7.PadRight(20)
                     st7 = st7.Substring(0, 20)
                     dgv1.Rows(r).Cells("GSTIN").Value = st7.Trim
                 End If
-                If xlRange.Cells(i, 8).Value2 IsNot Nothing Then
-                    Dim st8 As String = xlRange.Cells(i, 8).Value2.ToString
+                If xlRange.Cells(i, Adr).Value2 IsNot Nothing Then
+                    Dim st8 As String = xlRange.Cells(i, Adr).Value2.ToString
                     st8 = st8.PadRight(200)
                     st8 = st8.Substring(0, 200)
                     dgv1.Rows(r).Cells("Address").Value = st8.Trim
                 End If
-                If xlRange.Cells(i, 9).Value2 IsNot Nothing Then
-                    Dim st9 As String = xlRange.Cells(i, 9).Value2.ToString
+                If xlRange.Cells(i, Mob).Value2 IsNot Nothing Then
+                    Dim st9 As String = xlRange.Cells(i, Mob).Value2.ToString
                     st9 = st9.PadRight(20)
                     st9 = st9.Substring(0, 20)
                     dgv1.Rows(r).Cells("MobileNo").Value = st9.Trim
                 End If
-                If xlRange.Cells(i, 10).Value2 IsNot Nothing Then
-                    Dim st10 As String = xlRange.Cells(i, 10).Value2.ToString
+                If xlRange.Cells(i, PhN).Value2 IsNot Nothing Then
+                    Dim st10 As String = xlRange.Cells(i, PhN).Value2.ToString
                     st10 = st10.PadRight(20)
                     st10 = st10.Substring(0, 20)
                     dgv1.Rows(r).Cells("PhoneNo").Value = st10.Trim
                 End If
-                If xlRange.Cells(i, 11).Value2 IsNot Nothing Then
-                    Dim st11 As String = xlRange.Cells(i, 11).Value2.ToString
+                If xlRange.Cells(i, EId).Value2 IsNot Nothing Then
+                    Dim st11 As String = xlRange.Cells(i, EId).Value2.ToString
                     st11 = st11.PadRight(30)
                     st11 = st11.Substring(0, 30)
                     dgv1.Rows(r).Cells("EmailId").Value = st11.Trim
                 End If
-                If xlRange.Cells(i, 12).Value2 IsNot Nothing Then
-                    Dim st12 As String = xlRange.Cells(i, 12).Value2.ToString
+                If xlRange.Cells(i, LCC).Value2 IsNot Nothing Then
+                    Dim st12 As String = xlRange.Cells(i, LCC).Value2.ToString
                     st12 = st12.PadRight(50)
                     st12 = st12.Substring(0, 50)
                     dgv1.Rows(r).Cells("LCostCenter").Value = st12.Trim
                 Else
                     dgv1.Rows(r).Cells("LCostCenter").Value = "MAIN"
                 End If
-                If xlRange.Cells(i, 13).Value2 IsNot Nothing Then
-                    Dim st13 As String = xlRange.Cells(i, 13).Value2.ToString
+                If xlRange.Cells(i, Are).Value2 IsNot Nothing Then
+                    Dim st13 As String = xlRange.Cells(i, Are).Value2.ToString
                     st13 = st13.PadRight(50)
                     st13 = st13.Substring(0, 50)
                     dgv1.Rows(r).Cells("Area").Value = st13.Trim
