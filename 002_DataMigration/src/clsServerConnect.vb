@@ -35,8 +35,7 @@ Public Class clsServerConnect
         Try
             OpenConnection()
             Dim cmd As New SqlCommand(Query, Connect)
-            Dim r As Integer = cmd.ExecuteNonQuery()
-            ExecuteQuery = r
+            ExecuteQuery = cmd.ExecuteNonQuery()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical)
@@ -49,8 +48,7 @@ Public Class clsServerConnect
         Try
             OpenConnection()
             Dim cmd As New SqlCommand(Query, Connect)
-            Dim r As Integer = cmd.ExecuteNonQuery()
-            Execute = r
+            Execute = cmd.ExecuteNonQuery()
 
         Catch ex As Exception
             If ErrMsg Then MsgBox(ex.Message, MsgBoxStyle.Critical)

@@ -57,8 +57,7 @@ Public Class clsdbConnect
         Try
             OpenConnection()
             Dim cmd As New SqlCommand(Query, cn)
-            Dim r As Integer = cmd.ExecuteNonQuery()
-            ExecuteQuery = r
+            ExecuteQuery = cmd.ExecuteNonQuery()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical)
@@ -72,8 +71,7 @@ Public Class clsdbConnect
         Try
             OpenConnection()
             Dim cmd As New SqlCommand(Query, cn)
-            Dim r As Integer = cmd.ExecuteNonQuery()
-            Execute = r
+            Execute = cmd.ExecuteNonQuery()
 
         Catch ex As SqlException
             If ex.Number = 2627 Then  'sql uk constraint fired but no error msg needed
