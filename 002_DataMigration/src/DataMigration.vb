@@ -511,12 +511,12 @@ Public Class DataMigration
                 End If
                 If Agid = 0 Then
                 Else
-                    Dim nAgType As String = dgv1.Rows(i).Cells("Type").Value
-                    Dim blnAgType As Boolean = False
-                    Dim nAgT1 As String = "Cr"
-                    If nAgType.ToUpper = "DR" Then blnAgType = True : nAgT1 = "Dr"
-                    If nAgType.ToUpper = "CR" Then blnAgType = True : nAgT1 = "Cr"
-                    If blnAgType = True Then
+                    Dim nType As String = dgv1.Rows(i).Cells("Type").Value
+                    Dim blnValidType As Boolean = False
+                    Dim nDrCr As String = "Cr"
+                    If nType.ToUpper = "DR" Then blnValidType = True : nDrCr = "Dr"
+                    If nType.ToUpper = "CR" Then blnValidType = True : nDrCr = "Cr"
+                    If blnValidType = True Then
                         Dim Areaid As Integer = 1
                         If dgv1.Rows(i).Cells("Area").Value <> "<NONE>" Then Areaid = obj.GetAreaID(dgv1.Rows(i).Cells("Area").Value)
                         If Areaid = 0 Then
@@ -531,23 +531,21 @@ Public Class DataMigration
                             Dim strQry1 As String = "INSERT INTO [tblCostCenter] ([CostCenterId],[CostCenter],[Description],[Active]) VALUES (" & CCId & ",'" & Replace(dgv1.Rows(i).Cells("LCostCenter").Value, "'", "''") & "','','True')"
                             obj.ExecuteQuery(strQry1)
                         End If
-                        Dim CCIds As String = CCId.ToString
                         Dim strQry As String = "INSERT INTO [tblLedger]([LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[CreditLimit],[CreditDays],[DiscountPer]," & _
                                  "[Address],[PhoneNo],[MobileNo],[EmailId],[GSTIN],[AreaID],[Area],[Description],[Active],[Country]," & _
-                             "[State],[PriceListId],[PriceList],[Points],[CS],[CostCenterIds]) VALUES (" & LedgerId & ",'" & Replace(dgv1.Rows(i).Cells("LedgerName").Value.ToString.ToUpper(), "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("AliasName").Value.ToString.ToUpper(), "'", "''") & "'," & Agid & ",'" & Replace(dgv1.Rows(i).Cells("AccountGroup").Value, "'", "''") & "','" & nAgT1 & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & ",0,0,0"
+                             "[State],[PriceListId],[PriceList],[Points],[CS],[CostCenterIds]) VALUES (" & LedgerId & ",'" & Replace(dgv1.Rows(i).Cells("LedgerName").Value.ToString.ToUpper(), "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("AliasName").Value.ToString.ToUpper(), "'", "''") & "'," & Agid & ",'" & Replace(dgv1.Rows(i).Cells("AccountGroup").Value, "'", "''") & "','" & nDrCr & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & ",0,0,0"
                         strQry = strQry & ",'" & Replace(dgv1.Rows(i).Cells("Address").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("PhoneNo").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("MobileNo").Value, "'", "''") & "'" & ",'" & Replace(dgv1.Rows(i).Cells("EmailId").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("GSTIN").Value, "'", "''") & "'" & "," & Areaid & _
-                                 ",'" & Replace(dgv1.Rows(i).Cells("Area").Value, "'", "''") & "','','True','India','" & Replace(dgv1.Rows(i).Cells("State").Value, "'", "''") & "',0,'<NONE>',0" & ",'False','" & CCIds & "')"
+                                 ",'" & Replace(dgv1.Rows(i).Cells("Area").Value, "'", "''") & "','','True','India','" & Replace(dgv1.Rows(i).Cells("State").Value, "'", "''") & "',0,'<NONE>',0" & ",'False','" & CCId & "')"
                         If obj.Execute(strQry) <> 0 Then
                             If Val(dgv1.Rows(i).Cells("OpBalance").Value) > 0 Then
                                 ''''''''''''' Opening Bal ''''''''''''''''''''''''
-                                Dim Acid1 As Integer = 1
-                                Dim lid1 As Integer = LedgerId
+                                Dim OpLedgerId As Integer = 1
                                 Dim Ledger1 As String = dgv1.Rows(i).Cells("LedgerName").Value
                                 Dim Particular11 As String = "Opening Balance"
                                 Dim Particular12 As String = "To " & Ledger1
                                 Dim strAmount1 As String = "[AmountD]"
                                 Dim strAmount2 As String = "[AmountC]"
-                                If nAgT1.ToUpper = "CR" Then
+                                If nDrCr.ToUpper = "CR" Then
                                 Else
                                     strAmount1 = "[AmountC]"
                                     strAmount2 = "[AmountD]"
@@ -557,7 +555,7 @@ Public Class DataMigration
                                          "[Particulars1]," & strAmount1 & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration]," & _
                                          "[Particulars2],[BillNarration]) " & _
                                          "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & _
-                                          Acid1 & ",'Dr'," & lid1 & ",'" & Replace(Particular12, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
+                                          OpLedgerId & ",'Dr'," & LedgerId & ",'" & Replace(Particular12, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
                                           Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & LedgerId & ",0," & CCId & ",0,0,1,'','','')"
                                 obj.ExecuteQuery(strQry)
                                 AccountId = AccountId + 1
@@ -566,7 +564,7 @@ Public Class DataMigration
                                          "[Particulars1]," & strAmount2 & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration]," & _
                                          "[Particulars2],[BillNarration]) " & _
                                          "VALUES(" & AccountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & _
-                                          lid1 & ",'Cr'," & Acid1 & ",'" & Replace(Particular11, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
+                                          LedgerId & ",'Cr'," & OpLedgerId & ",'" & Replace(Particular11, "'", "''") & "','" & Replace(Ledger1, "'", "''") & "'," & _
                                           Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & LedgerId & ",0," & CCId & ",0,0,1,'','','')"
                                 obj.ExecuteQuery(strQry)
                                 AccountId = AccountId + 1
@@ -704,21 +702,21 @@ Public Class DataMigration
         Dim dt As New DataTable
         dt = Obj1.GetDataTable(strQry)
 
-        Dim CN1 As String = "DEMO COMPANY"
-        Dim Dt11 As DateTime = Now
-        Dim Dt12 As DateTime = Now
+        Dim CompanyName As String = "DEMO COMPANY"
+        Dim FyStartDate As DateTime = Now
+        Dim FyEndDate As DateTime = Now
 
 
         For Each r As DataRow In dt.Rows
-            CN1 = r("CompanyName")
-            Dt11 = r("FyStartDate")
-            Dt12 = r("FyEndDate")
+            CompanyName = r("CompanyName")
+            FyStartDate = r("FyStartDate")
+            FyEndDate = r("FyEndDate")
             chkBatchCode.Checked = r("BatchCode")
             chkMMRP.Checked = r("MMRP")
             chkExpiry.Checked = r("Expiry")
         Next
-        Me.Text = "DMT (PREMIUM) [" & CN1 & "] From [" & Dt11.ToString("dd-MMM-yyyy") & "] To [" & Dt12.ToString("dd-MMM-yyyy") & "]"
-        Me.dtpDate.Value = Dt11
+        Me.Text = "DMT (PREMIUM) [" & CompanyName & "] From [" & FyStartDate.ToString("dd-MMM-yyyy") & "] To [" & FyEndDate.ToString("dd-MMM-yyyy") & "]"
+        Me.dtpDate.Value = FyStartDate
         DatabaseName = "VALNOLIA" & cboCompany.Text
     End Sub
 
