@@ -224,15 +224,15 @@ Public Class DataMigration
                 End If
                 Dim BatchCode As String = dgv.Rows(i).Cells("BatchCode").Value
                 ''' For Batch ///
-                Dim CBT As String = "System"
-                If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 1 Then CBT = "MNF"
-                If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 2 Then CBT = "WS"
+                Dim BatchType As String = "System"
+                If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 1 Then BatchType = "MNF"
+                If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 2 Then BatchType = "WS"
                 Dim blnSkip As Boolean = False
                 If BatchCode <> "" Then
                     Dim BId As Integer = obj.GetBatchID(dgv.Rows(i).Cells("BatchCode").Value)
                     If BId = 0 Then
                         BId = obj.GetMaxID("BatchId", "tblBatch")
-                        strQry = "INSERT INTO [tblBatch] ([BatchId],[BatchType],[AN],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[Active],[ItemCode],[ItemName],[Rack],[iActive],[Size]) VALUES (" & BId & ",'" & CBT & "',0,'" & Replace(BatchCode, "'", "''") & "'," & ItemId & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & ",'True','" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "','0','True','" & Replace(dgv.Rows(i).Cells("Size").Value, "'", "''") & "')"
+                        strQry = "INSERT INTO [tblBatch] ([BatchId],[BatchType],[AN],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[Active],[ItemCode],[ItemName],[Rack],[iActive],[Size]) VALUES (" & BId & ",'" & BatchType & "',0,'" & Replace(BatchCode, "'", "''") & "'," & ItemId & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & ",'True','" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "','0','True','" & Replace(dgv.Rows(i).Cells("Size").Value, "'", "''") & "')"
                         obj.ExecuteQuery(strQry)
 
                         ''' For Size ///
@@ -308,16 +308,16 @@ Public Class DataMigration
                     Dim nPRate As Double = (Val(dgv.Rows(i).Cells("SRate").Value) / Val(dgv.Rows(i).Cells("Pack").Value)).ToString("0.00")
                     Dim nMRP As Double = (Val(dgv.Rows(i).Cells("MRP").Value) / Val(dgv.Rows(i).Cells("Pack").Value)).ToString("0.00")
                     Dim nBatchCode As String = ""
-                    If CBT <> "System" Then nBatchCode = dgv.Rows(i).Cells("BatchCode").Value
+                    If BatchType <> "System" Then nBatchCode = dgv.Rows(i).Cells("BatchCode").Value
                     Dim nPLUNO As String = ""
-                    If CBT = "WS" Then nPLUNO = dgv.Rows(i).Cells("PLUNO").Value
+                    If BatchType = "WS" Then nPLUNO = dgv.Rows(i).Cells("PLUNO").Value
                     strQry = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[Description],[MRP],[SRate],[CRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST]," & _
                              "[Cess],[CCess],[ItemType],[RawMaterial],[ROL],[Rack],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[SIncl],[PIncl],[Active],[Expiry],[Slab],[SaleUnit]," & _
                              "[CRatio],[SRate1],[MRP1],[blnSU]) VALUES(" & ItemId & ",'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & _
                              Catid & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "','',"
                     strQry = strQry & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & hsnid & ",'" & _
                             Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & IGST & "," & SGST & "," & CGST & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",0,'STOCK ITEM'" & ",'False',0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & _
-                            Mnfid & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','" & CBT & "','" & Replace(nBatchCode, "'", "''") & "','" & Replace(nPLUNO, "'", "''") & "'" & ",'True','False','True','False','False','" & Replace(dgv.Rows(i).Cells("SaleUnit").Value, "'", "''") & "'," & _
+                            Mnfid & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','" & BatchType & "','" & Replace(nBatchCode, "'", "''") & "','" & Replace(nPLUNO, "'", "''") & "'" & ",'True','False','True','False','False','" & Replace(dgv.Rows(i).Cells("SaleUnit").Value, "'", "''") & "'," & _
                             Val(dgv.Rows(i).Cells("Pack").Value) & "," & nPRate & "," & nMRP & ",'False')"
                     If Exist = False Then obj.Execute(strQry)
 
@@ -330,7 +330,7 @@ Public Class DataMigration
 
                         strQry = "INSERT INTO [tblStockHistory]([StockHisId],[ParentVoucher],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut]," & _
                              "[PRate],[SRate],[CRate],[MRP],[CostCenterId],[VchTypeID],[PValue],[Size]) " & _
-                             " VALUES (" & intStockHistId & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemId & "," & ItemId & ",0,'" & CBT & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(nQtyIn) & "," & Math.Abs(nQtyOut) & ",0,0,"
+                             " VALUES (" & intStockHistId & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemId & "," & ItemId & ",0,'" & BatchType & "','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & Math.Abs(nQtyIn) & "," & Math.Abs(nQtyOut) & ",0,0,"
                         strQry = strQry & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & CCId & ",0," & (Val(dgv.Rows(i).Cells("PRate").Value) * Val(dgv.Rows(i).Cells("SOH").Value)) & ",'" & Replace(dgv.Rows(i).Cells("Size").Value, "'", "''") & "')"
                         obj.ExecuteQuery(strQry)
                         intStockHistId = intStockHistId + 1
