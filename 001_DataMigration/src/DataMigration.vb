@@ -6,11 +6,11 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class DataMigration
     'ItemMaster
-    Public Const ICo As Integer = 1
     ''' <summary>
     ''' These are 1-based Excel column numbers on sheet 1. The code expects the columns in this
     ''' order, and column 1 must hold the item code.
     ''' </summary>
+    Public Const ICo As Integer = 1
     Public Const INa As Integer = 2
     Public Const Cat As Integer = 3
     Public Const PRat As Integer = 4
@@ -29,11 +29,11 @@ Public Class DataMigration
     Public Const SOH1 As Integer = 17
     Public Const COC As Integer = 18
     'Ledger
-    Public Const LNa As Integer = 1
     ''' <summary>
     ''' These are 1-based column numbers on sheet 2, reusing the same numbers as the item columns.
     ''' Column 1 must hold the ledger name.
     ''' </summary>
+    Public Const LNa As Integer = 1
     Public Const ANa As Integer = 2
     Public Const AGr As Integer = 3
     Public Const Tpe As Integer = 4
@@ -89,7 +89,7 @@ Public Class DataMigration
                 pb.Value += 1
                 lblStatus.Text = iCount.ToString + "/" + iRCount.ToString
                 ' A row counts only if column 1 holds a value. Blank rows add nothing to the grid.
-                If xlRange.Cells(iCount, 1).Value2 Is Nothing = False Then
+                If xlRange.Cells(iCount, ICo).Value2 Is Nothing = False Then
                     Dim iRow As Integer = dgv.Rows.Add()
                     ' The serial number shown is the spreadsheet row number minus one.
                     dgv.Rows(iRow).Cells("SlNo").Value = (iCount - 1)
@@ -444,7 +444,7 @@ Public Class DataMigration
                 Application.DoEvents()
             End If
             pb.Value += 1
-            If xlRange.Cells(iCount, 1).Value2 Is Nothing = False Then
+            If xlRange.Cells(iCount, LNa).Value2 Is Nothing = False Then
                 Dim iRow As Integer = dgv1.Rows.Add()
                 dgv1.Rows(iRow).Cells("SlNo1").Value = iCount - 1
                 Dim strLN As String = xlRange.Cells(iCount, LNa).Value2.ToString()
