@@ -245,10 +245,10 @@ Public Class DataMigration
         Dim iCtr As Integer = 0
         Dim strQry As String = ""
         Try
-            Dim iUID As Integer = 0
+            Dim iStockHisID As Integer = 0
             ' StockHisId is read once and counted up locally, and only after a stock row is
             ' inserted. The value returned is used directly as the first ID.
-            iUID = oDb.GetMaxID("[StockHisId]", "[tblStockHistory]")
+            iStockHisID = oDb.GetMaxID("[StockHisId]", "[tblStockHistory]")
             For i = 0 To dgv.Rows.Count - 1
                 Dim iItemID As Integer = 0
                 Dim bIsItemExists As Boolean = False
@@ -311,17 +311,17 @@ Public Class DataMigration
                     Dim gtCGST As Double = gtGST / 2
                     Dim gtSGST As Double = gtGST / 2
 
-                    Dim iHID1 As Integer = 1
+                    Dim iHSNID As Integer = 1
                     If dgv.Rows(i).Cells("HSNCode").Value <> "<NONE>" Then
-                        iHID1 = oDb.GetHSNID(dgv.Rows(i).Cells("HSNCode").Value)
+                        iHSNID = oDb.GetHSNID(dgv.Rows(i).Cells("HSNCode").Value)
                     End If
-                    If iHID1 = 0 Then
-                        iHID1 = oDb.GetMaxID("[HSNId]", "[tblHSN]")
+                    If iHSNID = 0 Then
+                        iHSNID = oDb.GetMaxID("[HSNId]", "[tblHSN]")
                         ' A new HSN row takes the GST and cess of the first item that names the
                         ' code. Later items with that code reuse the row by ID and keep their own
                         ' rates in tblItemMaster.
                         strQry = "INSERT INTO [tblHSN] ([HSNId],[HSNCode],[GSTPer],[IGSTPer],[SGSTPer],[CGSTPer],[CessPer],[Active]) " & _
-                                " VALUES(" & iHID1 & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & _
+                                " VALUES(" & iHSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & _
                                 gtGST & "," & gtIGST & "," & gtSGST & "," & gtCGST & "," & _
                                 Val(dgv.Rows(i).Cells("Cess").Value) & ",'True')"
                         oDb.ExecuteQuery(strQry)
@@ -362,7 +362,7 @@ Public Class DataMigration
                     ' The item insert runs only for a code not yet in tblItemMaster. An existing
                     ' item is not updated, but a new batch and its opening stock are still
                     ' written against the ID found.
-                    strQry = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[CRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[ItemType],[ROL],[Rack],[Unit],[MnfID],[Mnf],[SIncl],[PIncl],[Active],[Expiry],[SaleUnit],[CRatio],[PRS],[Composition]) VALUES(" & iItemID & ",'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & iCatID & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & iHID1 & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & gtIGST & "," & gtCGST & "," & gtSGST & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",'STOCK ITEM'" & ",0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & iMnfID & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','True','False','True','True','" & Replace(dgv.Rows(i).Cells("SaleUnit").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("CRatio").Value) & ",'False','" & Replace(dgv.Rows(i).Cells("Composition").Value, "'", "''") & "')"
+                    strQry = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[CRate],[PRate],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[ItemType],[ROL],[Rack],[Unit],[MnfID],[Mnf],[SIncl],[PIncl],[Active],[Expiry],[SaleUnit],[CRatio],[PRS],[Composition]) VALUES(" & iItemID & ",'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & iCatID & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & iHSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & gtIGST & "," & gtCGST & "," & gtSGST & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",'STOCK ITEM'" & ",0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & iMnfID & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','True','False','True','True','" & Replace(dgv.Rows(i).Cells("SaleUnit").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("CRatio").Value) & ",'False','" & Replace(dgv.Rows(i).Cells("Composition").Value, "'", "''") & "')"
                     If bIsItemExists = False Then
                         oDb.Execute(strQry)
                     End If
@@ -380,7 +380,7 @@ Public Class DataMigration
                             ' ItemID both take the item ID, and BatchId is 0. The date is inserted
                             ' in ISO 8601 form, which the server reads the same in any culture.
                             strQry = "INSERT INTO [tblStockHistory]([StockHisId],[ParentVoucher],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut],[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate],[MRP],[CostCenterId],[VchTypeID],[PValue],[ExpDate]) " & _
-                            " VALUES (" & iUID & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & iItemID & "," & iItemID & ",0,'MB','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & _
+                            " VALUES (" & iStockHisID & ",'Opening','Opening','" & dtpDate.Value.Date.ToString("s") & "'," & iItemID & "," & iItemID & ",0,'MB','" & Replace(dgv.Rows(i).Cells("BatchCode").Value, "'", "''") & "'," & _
                             Val(dgv.Rows(i).Cells("SOH").Value) & ",0" & ",0,0," & _
                             Val(dgv.Rows(i).Cells("PRate").Value) & "," & _
                             Val(dgv.Rows(i).Cells("SRate").Value) & "," & _
@@ -388,7 +388,7 @@ Public Class DataMigration
                             Val(dgv.Rows(i).Cells("MRP").Value) & "," & _
                             iCCID & ",0," & Val(dgv.Rows(i).Cells("PRate").Value) * Val(dgv.Rows(i).Cells("SOH").Value) & ",'" & Replace(dgv.Rows(i).Cells("ExpDate").Value, "'", "''") & "')"
                             oDb.ExecuteQuery(strQry)
-                            iUID += 1
+                            iStockHisID += 1
                             Application.DoEvents()
                         End If
                     End If
@@ -569,15 +569,15 @@ Public Class DataMigration
             pb.Value = 0
             pb.Maximum = dgv1.Rows.Count
             Dim iCtr As Integer = 0
-            Dim iUID As Integer = 0
-            Dim iVID As Integer = 0
+            Dim iAccountID As Integer = 0
+            Dim iLedgerID As Integer = 0
             ' AccountID and LedgerID are read once before the loop and then counted up locally.
             ' The values returned here are used directly as the first IDs to insert.
-            iUID = oDb.GetMaxID("[AccountID]", "[tblAccounts]")
-            iVID = oDb.GetMaxID("[LedgerID]", "[tblLedger]")
+            iAccountID = oDb.GetMaxID("[AccountID]", "[tblAccounts]")
+            iLedgerID = oDb.GetMaxID("[LedgerID]", "[tblLedger]")
             For i = 0 To dgv1.Rows.Count - 1
                 Dim agid As Integer = 0
-                ' CUSTOMER and SALES groups are not looked up: CUSTOMER is fixed at 10 and
+                ' CUSTOMER and SUPPLIER groups are not looked up: CUSTOMER is fixed at 10 and
                 ' SUPPLIER at 11. Any other name is looked up, and a result of 0 skips the row
                 ' with no message.
                 If dgv1.Rows(i).Cells("AccountGroup").Value = "CUSTOMER" Then
@@ -589,20 +589,20 @@ Public Class DataMigration
                 End If
                 If agid = 0 Then
                 Else
-                    Dim sSrc As String = dgv1.Rows(i).Cells("Type").Value
-                    Dim bSrc As Boolean = False
-                    Dim sTarget As String = "Cr"
+                    Dim sType As String = dgv1.Rows(i).Cells("Type").Value
+                    Dim bIsValidType As Boolean = False
+                    Dim sDrCr As String = "Cr"
                     ' Type is matched without regard to case and written as "Dr" or "Cr". Any
                     ' other value skips the row.
-                    If sSrc.ToUpper = "DR" Then
-                        bSrc = True
-                        sTarget = "Dr"
+                    If sType.ToUpper = "DR" Then
+                        bIsValidType = True
+                        sDrCr = "Dr"
                     End If
-                    If sSrc.ToUpper = "CR" Then
-                        bSrc = True
-                        sTarget = "Cr"
+                    If sType.ToUpper = "CR" Then
+                        bIsValidType = True
+                        sDrCr = "Cr"
                     End If
-                    If bSrc = True Then
+                    If bIsValidType = True Then
 
                         Dim iAreaID As Integer = 1
                         ' "<NONE>" maps to area ID 1, and a lookup result of 0 inserts a new area.
@@ -624,11 +624,10 @@ Public Class DataMigration
                             Dim Strqry As String = "INSERT INTO [tblCostCenter] ([CostCenterId],[CostCenter],[Description],[Active]) VALUES (" & iCCID & ",'" & Replace(dgv1.Rows(i).Cells("LCostCenter").Value, "'", "''") & "','','True')"
                             oDb.ExecuteQuery(Strqry)
                         End If
-                        Dim strCCID As String = iCCID.ToString
                         ' Ledger and alias names are upper-cased and the country is fixed.
                         ' CostCenterIds holds the single cost center ID as text.
                         Dim strSQL As String = "INSERT INTO [tblLedger]([LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[CreditLimit],[CreditDays],[DiscountPer],[Address],[PhoneNo],[MobileNo],[EmailId],[GSTIN],[AreaID],[Area],[Description],[Active],[Country],[State],[PriceListId],[PriceList],[Points],[CS],[CostCenterIds])" & _
-                                               " VALUES (" & iVID & ",'" & Replace(dgv1.Rows(i).Cells("LedgerName").Value.ToString.ToUpper, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("AliasName").Value.ToString.ToUpper, "'", "''") & "'," & agid & ",'" & Replace(dgv1.Rows(i).Cells("AccountGroup").Value, "'", "''") & "','" & sTarget & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & ",0,0,0" & ",'" & Replace(dgv1.Rows(i).Cells("Address").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("PhoneNo").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("MobileNo").Value, "'", "''") & "'" & ",'" & Replace(dgv1.Rows(i).Cells("EmailId").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("GSTIN").Value, "'", "''") & "'" & "," & iAreaID & ",'" & Replace(dgv1.Rows(i).Cells("Area").Value, "'", "''") & "'," & "'','True','India','" & Replace(dgv1.Rows(i).Cells("State").Value, "'", "''") & "',0,'<NONE>',0,'False','" & strCCID & "')"
+                                               " VALUES (" & iLedgerID & ",'" & Replace(dgv1.Rows(i).Cells("LedgerName").Value.ToString.ToUpper, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("AliasName").Value.ToString.ToUpper, "'", "''") & "'," & agid & ",'" & Replace(dgv1.Rows(i).Cells("AccountGroup").Value, "'", "''") & "','" & sDrCr & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & ",0,0,0" & ",'" & Replace(dgv1.Rows(i).Cells("Address").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("PhoneNo").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("MobileNo").Value, "'", "''") & "'" & ",'" & Replace(dgv1.Rows(i).Cells("EmailId").Value, "'", "''") & "','" & Replace(dgv1.Rows(i).Cells("GSTIN").Value, "'", "''") & "'" & "," & iAreaID & ",'" & Replace(dgv1.Rows(i).Cells("Area").Value, "'", "''") & "'," & "'','True','India','" & Replace(dgv1.Rows(i).Cells("State").Value, "'", "''") & "',0,'<NONE>',0,'False','" & iCCID & "')"
                         If (oDb.Execute(strSQL)) Then
                             ' Only balances above zero get voucher rows, so a zero or negative
                             ' value such as -500 stores the ledger with no opening entry.
@@ -638,29 +637,28 @@ Public Class DataMigration
                                 ' credits the new ledger. The second row reverses them. For a Cr
                                 ' balance of 500, the first row puts 500 in AmountD and the second
                                 ' puts 500 in AmountC; a Dr balance swaps the two amount columns.
-                                Dim iDr As Integer = 1
-                                Dim iCr As Integer = iVID
+                                Dim iOpLedgerID As Integer = 1
                                 Dim sLedgerName As String = dgv1.Rows(i).Cells("LedgerName").Value
                                 Dim sParticulars As String = "Opening Balance"
                                 Dim sParticulars1 As String = "To " & sLedgerName
                                 Dim strDr As String = "[AmountD]"
                                 Dim strCr As String = "[AmountC]"
-                                If (sTarget.ToUpper = "CR") Then
+                                If (sDrCr.ToUpper = "CR") Then
                                 Else
                                     strDr = "[AmountC]"
                                     strCr = "[AmountD]"
                                 End If
-                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strDr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iDr & ",'Dr'," & iCr & ",'" & Replace(sParticulars1, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
+                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strDr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iAccountID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iOpLedgerID & ",'Dr'," & iLedgerID & ",'" & Replace(sParticulars1, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iLedgerID & ",0," & iCCID & ",0,0,1,'','','')"
                                 oDb.ExecuteQuery(strSQL)
-                                iUID += 1
-                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strCr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iUID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iCr & ",'Cr'," & iDr & ",'" & Replace(sParticulars, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iVID & ",0," & iCCID & ",0,0,1,'','','')"
+                                iAccountID += 1
+                                strSQL = "INSERT INTO [tblAccounts]  ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & strCr & ",[VchId],[Set],[CostCenterId],[VchTypeId],[RefId],[SalesManID],[Narration],[Particulars2],[BillNarration]) VALUES(" & iAccountID & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & iLedgerID & ",'Cr'," & iOpLedgerID & ",'" & Replace(sParticulars, "'", "''") & "','" & Replace(sLedgerName, "'", "''") & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & "," & iLedgerID & ",0," & iCCID & ",0,0,1,'','','')"
                                 oDb.ExecuteQuery(strSQL)
-                                iUID += 1
+                                iAccountID += 1
                                 Application.DoEvents()
                             End If
                             ' LedgerID advances only when the ledger insert returns True, so a
                             ' failed row leaves its ID for the next row.
-                            iVID += 1
+                            iLedgerID += 1
                         End If
                     End If
                 End If
