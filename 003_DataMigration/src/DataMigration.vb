@@ -65,7 +65,7 @@ Public Class DataMigration
                 pb.Value = pb.Value + 1
                 ' Only rows with a value in column 1 become grid rows; rows with a blank first
                 ' cell are skipped.
-                If excelRange.Cells(i, 1).Value2 Is Nothing = False Then
+                If excelRange.Cells(i, ICo).Value2 Is Nothing = False Then
                     Dim r As Integer = dgv.Rows.Add()
 
                     ' SlNo is the sheet row number minus one, so sheet row 2 (the first after the
