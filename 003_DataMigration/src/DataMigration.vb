@@ -162,7 +162,7 @@ Public Class DataMigration
     End Sub
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         Dim Conn As New clsdbConnect
-        Dim Barcode, BatchCode, BatchType As String
+        Dim Qry, BatchCode, BatchType As String
         Dim ItemID, CategoryID, MNFId, BatchId As Integer
         pb.Visible = True
         pb.Value = 0
@@ -190,10 +190,10 @@ Public Class DataMigration
                 If BatchId = 0 Then ' New Batch
                     BatchId = Conn.GetMaxID("BatchId", "tblBatch")
                     ' The batch stores CRate equal to PRate and MRP equal to SRate.
-                    Barcode = "INSERT INTO [tblBatch] " & _
+                    Qry = "INSERT INTO [tblBatch] " & _
                           "([BatchId],[BatchType],[AN],[BatchCode],[ItemID],[PRate],[CRate],[SRate],[MRP],[Active]) VALUES (" & BatchId & ",'" & BatchType & "',0,'" & SqlText(BatchCode) & "'," & ItemID & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & _
                           Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & ",'True')"
-                    Conn.ExecuteQuery(Barcode)
+                    Conn.ExecuteQuery(Qry)
                 Else
                     MsgBox("Batchcode already Exist,skip this item")
                     ' An existing batch code skips the whole item: category, manufacturer, item
@@ -207,44 +207,44 @@ Public Class DataMigration
                 ' named "<NONE>". The manufacturer below works the same way.
                 If CategoryID = 0 Then
                     CategoryID = Conn.GetMaxID("[CategoryID]", "[tblCategories]")
-                    Barcode = "INSERT INTO [tblCategories] ([CategoryID],[Category],[Description],[Active],[SalesItem]) " & _
+                    Qry = "INSERT INTO [tblCategories] ([CategoryID],[Category],[Description],[Active],[SalesItem]) " & _
                          "VALUES(" & CategoryID & ",'" & SqlText(dgv.Rows(i).Cells("Category").Value) & "','','True','True')"
-                    Conn.ExecuteQuery(Barcode)
+                    Conn.ExecuteQuery(Qry)
                 End If
                 MNFId = Conn.GetMnfID(dgv.Rows(i).Cells("MNF").Value)
                 If MNFId = 0 Then
                     MNFId = Conn.GetMaxID("[MnfId]", "[tblMnf]")
-                    Barcode = "INSERT INTO [tblMnf]([MnfId],[Mnf],[Description],[Active]) " & _
+                    Qry = "INSERT INTO [tblMnf]([MnfId],[Mnf],[Description],[Active]) " & _
                         "VALUES(" & MNFId & ",'" & SqlText(dgv.Rows(i).Cells("MNF").Value) & "','','True')"
-                    Conn.ExecuteQuery(Barcode)
+                    Conn.ExecuteQuery(Qry)
                 End If
                 Dim VAtPer As Double
 
                 VAtPer = Val(dgv.Rows(i).Cells("VAT").Value)
                 ' Apostrophes in item code and name are removed, not doubled. "Joe's" is stored as
                 ' "Joes", while category and manufacturer keep theirs through SqlText.
-                Barcode = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[Description],[SRate],[CRate],[PRate],[MRP],[VAT],[PVAT]," & _
+                Qry = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[Description],[SRate],[CRate],[PRate],[MRP],[VAT],[PVAT]," & _
                       "[ItemType],[RawMaterial],[ROL],[Rack],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[SIncl],[PIncl],[Active],[Expiry]) VALUES(" & ItemID & _
                       ",'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "") & "','" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "") & "'," & CategoryID & _
                       ",'" & SqlText(dgv.Rows(i).Cells("Category").Value) & "','',"
                 ' The values run in column order: SRate, CRate (=PRate), PRate, MRP (=SRate), VAT,
                 ' and PVAT (also from the VAT cell).
-                Barcode = Barcode & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("VAT").Value) & "," & Val(dgv.Rows(i).Cells("VAT").Value) & _
+                Qry = Qry & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("VAT").Value) & "," & Val(dgv.Rows(i).Cells("VAT").Value) & _
                          ",'STOCK ITEM'"
-                Barcode = Barcode & ",'False',0,'0','BASIC'," & MNFId & ",'" & SqlText(dgv.Rows(i).Cells("MNF").Value) & "','" & BatchType & "','" & SqlText(dgv.Rows(i).Cells("BatchCode").Value) & "','','True'"
-                Barcode = Barcode & ",'False','True','False')"
-                Conn.Execute(Barcode)
+                Qry = Qry & ",'False',0,'0','BASIC'," & MNFId & ",'" & SqlText(dgv.Rows(i).Cells("MNF").Value) & "','" & BatchType & "','" & SqlText(dgv.Rows(i).Cells("BatchCode").Value) & "','','True'"
+                Qry = Qry & ",'False','True','False')"
+                Conn.Execute(Qry)
                 ' Opening stock is written only for a positive quantity. Zero, blank or negative
                 ' SOH adds no history row.
                 If Val(dgv.Rows(i).Cells("SOH").Value) > 0 Then
                     Dim StockHisId As Integer = Conn.GetMaxID("[StockHisId]", "[tblStockHistory]")
                     ' RefId repeats the item ID, and the row is typed 'Opening' on the picker
                     ' date.
-                    Barcode = "INSERT INTO [tblStockHistory]([StockHisId],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut]," & _
+                    Qry = "INSERT INTO [tblStockHistory]([StockHisId],[VchType],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode],[QtyIN],[QtyOut]," & _
                           "[FreeQtyIn],[FreeQtyOut],[PRate],[SRate],[CRate]) " & _
                     " VALUES (" & StockHisId & ",'Opening','" & dtpDate.Value.Date.ToString("s") & "'," & ItemID & "," & ItemID & ",0,'" & BatchType & "','" & SqlText(dgv.Rows(i).Cells("BatchCode").Value) & "'," & Val(dgv.Rows(i).Cells("SOH").Value) & ",0" & _
                     ",0,0," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & ")"
-                    Conn.ExecuteQuery(Barcode)
+                    Conn.ExecuteQuery(Qry)
                 End If
 
             End If
@@ -361,7 +361,7 @@ Public Class DataMigration
     Private Sub btnExport1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport1.Click
         Try
             Dim Conn As New clsdbConnect
-            Dim Barcode As String
+            Dim Qry As String
             Dim LedgerID, AccountGroupID As Integer
 
 
@@ -375,29 +375,29 @@ Public Class DataMigration
                 ' Ledgers whose account group gives ID 0 are skipped without a message.
                 If AccountGroupID = 0 Then
                 Else
-                    Dim DrCr, AC As String
-                    DrCr = CStr(dgv1.Rows(i).Cells("Type").Value)
+                    Dim LedgerType, DrCr As String
+                    LedgerType = CStr(dgv1.Rows(i).Cells("Type").Value)
 
                     Dim DoSave As Boolean = False
-                    AC = "Cr"
+                    DrCr = "Cr"
 
                     ' Only "DR" or "CR", in any case, are accepted, and they are written as
                     ' "Dr"/"Cr". Any other type skips the row.
-                    If DrCr.ToUpper = "DR" Then
+                    If LedgerType.ToUpper = "DR" Then
                         DoSave = True
-                        AC = "Dr"
+                        DrCr = "Dr"
                     End If
-                    If DrCr.ToUpper = "CR" Then
+                    If LedgerType.ToUpper = "CR" Then
                         DoSave = True
-                        AC = "Cr"
+                        DrCr = "Cr"
                     End If
 
                     If DoSave = True Then
-                        Barcode = "INSERT INTO [tblLedger]" & _
+                        Qry = "INSERT INTO [tblLedger]" & _
                                 "([LedgerID],[LedgerName],[AliasName],[AccountGroupID],[AccountGroup],[Type],[OpBalance],[CreditLimit],[CreditDays],[DiscountPer],[Address],[PhoneNo],[MobileNo],[EmailId],[TRN],[AreaID],[Area],[Description],[Active],[PriceListId],[PriceList],[Country],[State]) " & _
                                 "VALUES (" & LedgerID & ",'" & SqlText(dgv1.Rows(i).Cells("LedgerName").Value.ToString.ToUpper) & "','" & SqlText(dgv1.Rows(i).Cells("AliasName").Value.ToString.ToUpper) & _
                                   "'," & AccountGroupID & ",'" & SqlText(dgv1.Rows(i).Cells("AccountGroup").Value) & _
-                                  "','" & AC & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & _
+                                  "','" & DrCr & "'," & Val(dgv1.Rows(i).Cells("OpBalance").Value) & _
                                   ",0,0,0" & _
                                    ",'" & SqlText(dgv1.Rows(i).Cells("Address").Value) & _
                                     "','" & SqlText(dgv1.Rows(i).Cells("PhoneNo").Value) & _
@@ -406,11 +406,11 @@ Public Class DataMigration
                                        ",'" & SqlText(dgv1.Rows(i).Cells("EmailId").Value) & _
                                          "','" & SqlText(dgv1.Rows(i).Cells("TRN1").Value) & _
                                           "',1,'<NONE>','','True',0,'<NONE>','India','Kerala - 32')"
-                        If Conn.Execute(Barcode) Then
+                        If Conn.Execute(Qry) Then
                             ' A voucher is made only when the ledger insert reports success and
                             ' the balance is positive. Negative or zero balances get none.
                             If Val(dgv1.Rows(i).Cells("OpBalance").Value) > 0 Then
-                                VoucherInsert(LedgerID, CStr(dgv1.Rows(i).Cells("LedgerName").Value), AC, Val(dgv1.Rows(i).Cells("OpBalance").Value))
+                                VoucherInsert(LedgerID, CStr(dgv1.Rows(i).Cells("LedgerName").Value), DrCr, Val(dgv1.Rows(i).Cells("OpBalance").Value))
                             End If
                         End If
                     End If
@@ -427,7 +427,7 @@ Public Class DataMigration
     End Sub
     Function VoucherInsert(ByVal ID As Integer, ByVal Ledger As String, ByVal DrCr As String, ByVal OpBalance As Double) As Boolean
         Dim Con As New clsdbConnect
-        Dim LID, CID As Integer
+        Dim OpLID As Integer
         Dim Qry, Part, PartC, AD, AC As String
         VoucherInsert = False
         Part = "Opening Balance"
@@ -436,8 +436,7 @@ Public Class DataMigration
         AC = "[AmountC]"
         ' Opening vouchers post against the ledger named 'OPENING BALANCE', so that ledger must
         ' already exist in the target company before ledgers are exported.
-        LID = Con.GetID("SELECT [LedgerID] FROM [tblLedger] WHERE [LedgerName]='OPENING BALANCE'")
-        CID = ID
+        OpLID = Con.GetID("SELECT [LedgerID] FROM [tblLedger] WHERE [LedgerName]='OPENING BALANCE'")
         ' Two rows make one voucher, linked by VchId = ledger ID. For "Cr", the first row goes to
         ' AmountD and the second to AmountC; any other type swaps them. Example: Cr 500 writes
         ' AmountD 500 (opening ledger Dr, new ledger Cr), then AmountC 500 with the ledgers
@@ -449,7 +448,7 @@ Public Class DataMigration
         End If
         Dim AID As Integer = Con.GetMaxID("[AccountID]", "[tblAccounts]")
         Qry = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AD & ",[VchId],[Set]) VALUES(" & AID & ",'','OpeningBalance','" & _
-        dtpDate.Value.Date.ToString("s") & "'," & LID & ",'Dr'," & CID & ",'" & SqlText(PartC) & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
+        dtpDate.Value.Date.ToString("s") & "'," & OpLID & ",'Dr'," & ID & ",'" & SqlText(PartC) & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
         ' VoucherInsert ends True when either insert's ExecuteQuery result is 0.
         If Con.ExecuteQuery(Qry) = 0 Then
             VoucherInsert = True
@@ -458,7 +457,7 @@ Public Class DataMigration
         ' second row gets its own AccountID.
         AID = Con.GetMaxID("[AccountID]", "[tblAccounts]")
         Qry = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & AC & ",[VchId],[Set]) VALUES(" & AID & ",'','OpeningBalance','" & _
-     dtpDate.Value.Date.ToString("s") & "'," & CID & ",'Cr'," & LID & ",'" & Part & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
+     dtpDate.Value.Date.ToString("s") & "'," & ID & ",'Cr'," & OpLID & ",'" & Part & "','" & SqlText(Ledger) & "'," & OpBalance & "," & ID & ",0)"
         If Con.ExecuteQuery(Qry) = 0 Then
             VoucherInsert = True
         End If
@@ -551,7 +550,7 @@ Public Class DataMigration
     Private Sub btnExport2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport2.Click
         Try
             Dim Conn As New clsdbConnect
-            Dim Barcode As String
+            Dim Qry As String
             Dim AccountGroupID As Integer
 
             pb.Visible = True
@@ -570,12 +569,12 @@ Public Class DataMigration
                         If AccountGroupID <= 100 Then
                             AccountGroupID = 101
                         End If
-                        Barcode = "INSERT INTO [tblAccountGroup] " & _
+                        Qry = "INSERT INTO [tblAccountGroup] " & _
                             "([AccountGroupID],[AccountGroup],[BaseGroup],[Active]) " & _
                              " VALUES(" & AccountGroupID & ",'" & SqlText(dgv2.Rows(i).Cells("AccountGroup1").Value) & _
                                "','" & SqlText(dgv2.Rows(i).Cells("BaseGroup").Value) & "','True')"
 
-                        Conn.Execute(Barcode)
+                        Conn.Execute(Qry)
                     End If
                 End If
                 pb.Value = pb.Value + 1
