@@ -13,8 +13,7 @@ Public Class DataMigration
     Public Const ICo As Integer = 1 ' ITEM CODE
     ''' <summary>
     ''' Each item column is the one before it plus one, so inserting a sheet column means shifting
-    ''' every constant after it. The loader reads columns 2 to 10 and 16 by literal number, so for
-    ''' those columns changing these constants alone does not move what is read.
+    ''' every constant after it.
     ''' </summary>
     Public Const INa As Integer = ICo + 1 ' ITEM NAME
     Public Const Cat As Integer = INa + 1 ' CATEGORY
@@ -34,10 +33,6 @@ Public Class DataMigration
 
     'LEDGER IS SHEET INDEX 2
     Public Const LNa As Integer = 1 '  Ledger Name
-    ''' <summary>
-    ''' The ledger loader reads columns 1 to 10 by literal number. These constants must be kept in
-    ''' step with those reads by hand.
-    ''' </summary>
     Public Const ANa As Integer = 2 '  Alias Name
     Public Const AGr As Integer = 3 '  Account Group
     Public Const Tpe As Integer = 4 '  Type
@@ -98,8 +93,8 @@ Public Class DataMigration
                     s = s.PadRight(50) : s = s.Substring(0, 50)
                     dgv.Rows(r).Cells("ItemCode").Value = s.Trim
                     '2. ItemName
-                    If oRange.Cells(i, 2).Value2 IsNot Nothing Then
-                        Dim sName As String = oRange.Cells(i, 2).Value2.ToString
+                    If oRange.Cells(i, INa).Value2 IsNot Nothing Then
+                        Dim sName As String = oRange.Cells(i, INa).Value2.ToString
                         sName = sName.PadRight(100) : sName = sName.Substring(0, 100)
                         dgv.Rows(r).Cells("ItemName").Value = sName.Trim
                     Else
@@ -107,57 +102,57 @@ Public Class DataMigration
                         dgv.Rows(r).Cells("ItemName").Value = dgv.Rows(r).Cells("ItemCode").Value
                     End If
                     '3. Category
-                    If oRange.Cells(i, 3).Value2 IsNot Nothing Then
-                        Dim sCategory As String = oRange.Cells(i, 3).Value2.ToString
+                    If oRange.Cells(i, Cat).Value2 IsNot Nothing Then
+                        Dim sCategory As String = oRange.Cells(i, Cat).Value2.ToString
                         sCategory = sCategory.PadRight(50) : sCategory = sCategory.Substring(0, 50)
                         dgv.Rows(r).Cells("Category").Value = sCategory.Trim
                     Else
                         dgv.Rows(r).Cells("Category").Value = "<NONE>"
                     End If
                     '4. P.Rate
-                    If oRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("PRate").Value = oRange.Cells(i, 4).Value2.ToString
+                    If oRange.Cells(i, PRat).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("PRate").Value = oRange.Cells(i, PRat).Value2.ToString
                     Else
                         ' Blank numeric cells default to 0. The export reads every number through
                         ' Val, so text and numbers both work.
                         dgv.Rows(r).Cells("PRate").Value = 0
                     End If
                     '5. S.Rate
-                    If oRange.Cells(i, 5).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("SRate").Value = oRange.Cells(i, 5).Value2.ToString
+                    If oRange.Cells(i, SRat).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("SRate").Value = oRange.Cells(i, SRat).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("SRate").Value = 0
                     End If
                     '6. MRP
-                    If oRange.Cells(i, 6).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("MRP").Value = oRange.Cells(i, 6).Value2.ToString
+                    If oRange.Cells(i, MRP1).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("MRP").Value = oRange.Cells(i, MRP1).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("MRP").Value = 0
                     End If
                     '7. Unit
-                    If oRange.Cells(i, 7).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("Unit").Value = oRange.Cells(i, 7).Value2.ToString
+                    If oRange.Cells(i, Unt).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("Unit").Value = oRange.Cells(i, Unt).Value2.ToString
                     Else
                         ' A blank unit defaults to "BASIC".
                         dgv.Rows(r).Cells("Unit").Value = "BASIC"
                     End If
                     '8. HSNCode
-                    If oRange.Cells(i, 8).Value2 IsNot Nothing Then
-                        Dim sHSN As String = oRange.Cells(i, 8).Value2.ToString
+                    If oRange.Cells(i, HSN).Value2 IsNot Nothing Then
+                        Dim sHSN As String = oRange.Cells(i, HSN).Value2.ToString
                         sHSN = sHSN.PadRight(10) : sHSN = sHSN.Substring(0, 10)
                         dgv.Rows(r).Cells("HSNCode").Value = sHSN.Trim
                     Else
                         dgv.Rows(r).Cells("HSNCode").Value = "<NONE>"
                     End If
                     '9. GST
-                    If oRange.Cells(i, 9).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("GST").Value = oRange.Cells(i, 9).Value2.ToString
+                    If oRange.Cells(i, GPer).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("GST").Value = oRange.Cells(i, GPer).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("GST").Value = "0"
                     End If
                     '10. Cess
-                    If oRange.Cells(i, 10).Value2 IsNot Nothing Then
-                        dgv.Rows(r).Cells("Cess").Value = oRange.Cells(i, 10).Value2.ToString
+                    If oRange.Cells(i, Ces).Value2 IsNot Nothing Then
+                        dgv.Rows(r).Cells("Cess").Value = oRange.Cells(i, Ces).Value2.ToString
                     Else
                         dgv.Rows(r).Cells("Cess").Value = "0"
                     End If
@@ -192,8 +187,8 @@ Public Class DataMigration
                         dgv.Rows(r).Cells("PLUNo").Value = oRange.Cells(i, PNo).Value2.ToString
                     End If
                     '16 Description
-                    If oRange.Cells(i, 16).Value2 IsNot Nothing Then
-                        Dim sDesc As String = oRange.Cells(i, 16).Value2.ToString
+                    If oRange.Cells(i, Des).Value2 IsNot Nothing Then
+                        Dim sDesc As String = oRange.Cells(i, Des).Value2.ToString
                         sDesc = sDesc.PadRight(200) : sDesc = sDesc.Substring(0, 200)
                         dgv.Rows(r).Cells("Description").Value = sDesc.Trim
                     End If
@@ -410,15 +405,15 @@ Public Class DataMigration
         For i As Integer = 2 To rw 'START FROM ROW 2
             pb.Value += 1
             '1. Ledger Name -- Text (must)
-            If oRange.Cells(i, 1).Value2 IsNot Nothing Then
+            If oRange.Cells(i, LNa).Value2 IsNot Nothing Then
                 Dim r As Integer = dgv1.Rows.Add()
                 dgv1.Rows(r).Cells("SlNo1").Value = i - 1
-                Dim s As String = oRange.Cells(i, 1).Value2.ToString
+                Dim s As String = oRange.Cells(i, LNa).Value2.ToString
                 s = s.PadRight(50) : s = s.Substring(0, 50)
                 dgv1.Rows(r).Cells("LedgerName").Value = s.Trim
                 '2. Alias Name (o/p)
-                If oRange.Cells(i, 2).Value2 IsNot Nothing Then
-                    Dim s1 As String = oRange.Cells(i, 2).Value2.ToString
+                If oRange.Cells(i, ANa).Value2 IsNot Nothing Then
+                    Dim s1 As String = oRange.Cells(i, ANa).Value2.ToString
                     s1 = s1.PadRight(100) : s1 = s1.Substring(0, 100)
                     dgv1.Rows(r).Cells("AliasName").Value = s1.Trim
                 Else
@@ -427,8 +422,8 @@ Public Class DataMigration
 
                 '3. AccountGroup (OPTIONAL) Ledger Group(Any of CustomerS/Supplier)-- Text otherwise leave line blank; must Group- customer or supplier
                 If cboAccountGroup.Text = "<NA>" Then
-                    If oRange.Cells(i, 3).Value2 IsNot Nothing Then
-                        Dim s2 As String = oRange.Cells(i, 3).Value2.ToString
+                    If oRange.Cells(i, AGr).Value2 IsNot Nothing Then
+                        Dim s2 As String = oRange.Cells(i, AGr).Value2.ToString
                         s2 = s2.PadRight(50) : s2 = s2.Substring(0, 50)
                         dgv1.Rows(r).Cells("AccountGroup").Value = s2.Trim
                     End If
@@ -437,8 +432,8 @@ Public Class DataMigration
                 End If
                 '4. Type  (DEFAULT Cr)'
                 If cboDrCr.Text = "<NA>" Then
-                    If oRange.Cells(i, 4).Value2 IsNot Nothing Then
-                        dgv1.Rows(r).Cells("Type").Value = oRange.Cells(i, 4).Value2.ToString
+                    If oRange.Cells(i, Tpe).Value2 IsNot Nothing Then
+                        dgv1.Rows(r).Cells("Type").Value = oRange.Cells(i, Tpe).Value2.ToString
                     Else
                         dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
@@ -446,38 +441,38 @@ Public Class DataMigration
                     dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
                 '5. Op.Balance 
-                If oRange.Cells(i, 5).Value2 IsNot Nothing Then
-                    dgv1.Rows(r).Cells("OpBalance").Value = oRange.Cells(i, 5).Value2.ToString
+                If oRange.Cells(i, OPB).Value2 IsNot Nothing Then
+                    dgv1.Rows(r).Cells("OpBalance").Value = oRange.Cells(i, OPB).Value2.ToString
                 Else
                     dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
                 '6. GSTIN
-                If oRange.Cells(i, 6).Value2 IsNot Nothing Then
-                    Dim s5 As String = oRange.Cells(i, 6).Value2.ToString
+                If oRange.Cells(i, TRN).Value2 IsNot Nothing Then
+                    Dim s5 As String = oRange.Cells(i, TRN).Value2.ToString
                     s5 = s5.PadRight(20) : s5 = s5.Substring(0, 20)
                     dgv1.Rows(r).Cells("GSTIN").Value = s5.Trim
                 End If
                 '7. Address
-                If oRange.Cells(i, 7).Value2 IsNot Nothing Then
-                    Dim s6 As String = oRange.Cells(i, 7).Value2.ToString
+                If oRange.Cells(i, Adr).Value2 IsNot Nothing Then
+                    Dim s6 As String = oRange.Cells(i, Adr).Value2.ToString
                     s6 = s6.PadRight(200) : s6 = s6.Substring(0, 200)
                     dgv1.Rows(r).Cells("Address").Value = s6.Trim 'get address up to 200 chars
                 End If
                 '8. MobileNo
-                If oRange.Cells(i, 8).Value2 IsNot Nothing Then
-                    Dim s7 As String = oRange.Cells(i, 8).Value2.ToString
+                If oRange.Cells(i, Mob).Value2 IsNot Nothing Then
+                    Dim s7 As String = oRange.Cells(i, Mob).Value2.ToString
                     s7 = s7.PadRight(20) : s7 = s7.Substring(0, 20)
                     dgv1.Rows(r).Cells("MobileNo").Value = s7.Trim
                 End If
                 '9. PhoneNo
-                If oRange.Cells(i, 9).Value2 IsNot Nothing Then
-                    Dim s8 As String = oRange.Cells(i, 9).Value2.ToString
+                If oRange.Cells(i, PhN).Value2 IsNot Nothing Then
+                    Dim s8 As String = oRange.Cells(i, PhN).Value2.ToString
                     s8 = s8.PadRight(20) : s8 = s8.Substring(0, 20)
                     dgv1.Rows(r).Cells("PhoneNo").Value = s8.Trim
                 End If
                 '10. EmailId
-                If oRange.Cells(i, 10).Value2 IsNot Nothing Then
-                    Dim s9 As String = oRange.Cells(i, 10).Value2.ToString
+                If oRange.Cells(i, EId).Value2 IsNot Nothing Then
+                    Dim s9 As String = oRange.Cells(i, EId).Value2.ToString
                     s9 = s9.PadRight(30) : s9 = s9.Substring(0, 30)
                     dgv1.Rows(r).Cells("EmailId").Value = s9.Trim
                 End If
