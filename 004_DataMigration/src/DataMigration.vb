@@ -232,15 +232,15 @@ Public Class DataMigration
         Dim sqlItem As String = ""
         For i As Integer = 0 To dgv.Rows.Count - 1
 
-            Dim ItemID As Integer = 0, IsUpdate As Boolean = False
+            Dim ItemID As Integer = 0, IsExist As Boolean = False
             ' An item whose code already exists keeps its ID and its master row is not rewritten.
             ' Its batch, category, manufacturer, tax code and opening stock are still processed.
             If cn.isExist("SELECT [ItemCode] FROM [tblItemMaster] WHERE [ItemCode] ='" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "'") Then
                 ItemID = cn.GetItemID(dgv.Rows(i).Cells("ItemCode").Value)
-                IsUpdate = True
+                IsExist = True
             Else
                 ItemID = cn.GetMaxID("[ItemID]", "[tblItemMaster]")
-                IsUpdate = False
+                IsExist = False
             End If
             '------------------BATCHTYPE---------------------------
             Dim BatchCode As String = dgv.Rows(i).Cells("BatchCode").Value
@@ -309,7 +309,7 @@ Public Class DataMigration
                     cn.ExecuteQuery(sqlItem)
                 End If
                 '----------------------------------------------------------------------------
-                Dim TotalGST As Double = Val(dgv.Rows(i).Cells("GST").Value), GSTPer As Double = TotalGST, CGSTPer As Double = TotalGST / 2, SGSTPer As Double = TotalGST / 2
+                Dim TotalGST As Double = Val(dgv.Rows(i).Cells("GST").Value), IGSTPer As Double = TotalGST, CGSTPer As Double = TotalGST / 2, SGSTPer As Double = TotalGST / 2
 
                 Dim HSNID As Integer = 1
                 If dgv.Rows(i).Cells("HSNCode").Value <> "<NONE>" Then
@@ -322,7 +322,7 @@ Public Class DataMigration
                     ' sets the rates stored in tblHSN. Later items reuse that row but keep their
                     ' own rates on the item.
                     sqlItem = "INSERT INTO [tblHSN] ([HSNId],[HSNCode],[GSTPer],[IGSTPer],[SGSTPer],[CGSTPer],[CessPer],[CCessPer],[Description],[Active],[Slab]) " & _
-                              " VALUES(" & HSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & TotalGST & "," & GSTPer & "," & SGSTPer & "," & CGSTPer & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",0,'','True','False')"
+                              " VALUES(" & HSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & TotalGST & "," & IGSTPer & "," & SGSTPer & "," & CGSTPer & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",0,'','True','False')"
 
                     cn.ExecuteQuery(sqlItem)
                 End If
@@ -340,11 +340,11 @@ Public Class DataMigration
 
                 '-PREPARE ITEM QUERY & INSERT
                 sqlItem = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[MRP],[SRate],[CRate],[PRate],[Unit],[HSNId],[HSNCode],[IGST],[CGST],[SGST],[Cess],[CCess],[ItemType],[RawMaterial],[ROL],[Rack],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[Description],[SIncl],[PIncl],[Active],[Expiry],[Slab]) " & _
-                        "VALUES(" & ItemID & ",N'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & CategoryID & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & ",'" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & HSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & GSTPer & "," & CGSTPer & "," & SGSTPer & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",0,'STOCK ITEM'" & _
+                        "VALUES(" & ItemID & ",N'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & CategoryID & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("MRP").Value) & "," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & ",'" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & HSNID & ",'" & Replace(dgv.Rows(i).Cells("HSNCode").Value, "'", "''") & "'," & IGSTPer & "," & CGSTPer & "," & SGSTPer & "," & Val(dgv.Rows(i).Cells("Cess").Value) & ",0,'STOCK ITEM'" & _
                         ",'False',0,'0'," & MnfID & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','" & BatchType & "','" & Replace(ItemBatchCode, "'", "''") & "','" & Replace(ItemPLUNo, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("Description").Value, "'", "''") & "','True','False','True','False','False')"
                 ' Only new items are inserted, so re-exporting the same sheet never changes
                 ' existing item details.
-                If IsUpdate = False Then
+                If IsExist = False Then
                     cn.Execute(sqlItem)
                 End If
                 'VOUCHER INSERT
@@ -408,14 +408,14 @@ Public Class DataMigration
             If oRange.Cells(i, LNa).Value2 IsNot Nothing Then
                 Dim r As Integer = dgv1.Rows.Add()
                 dgv1.Rows(r).Cells("SlNo1").Value = i - 1
-                Dim s As String = oRange.Cells(i, LNa).Value2.ToString
-                s = s.PadRight(50) : s = s.Substring(0, 50)
-                dgv1.Rows(r).Cells("LedgerName").Value = s.Trim
+                Dim sName As String = oRange.Cells(i, LNa).Value2.ToString
+                sName = sName.PadRight(50) : sName = sName.Substring(0, 50)
+                dgv1.Rows(r).Cells("LedgerName").Value = sName.Trim
                 '2. Alias Name (o/p)
                 If oRange.Cells(i, ANa).Value2 IsNot Nothing Then
-                    Dim s1 As String = oRange.Cells(i, ANa).Value2.ToString
-                    s1 = s1.PadRight(100) : s1 = s1.Substring(0, 100)
-                    dgv1.Rows(r).Cells("AliasName").Value = s1.Trim
+                    Dim sAlias As String = oRange.Cells(i, ANa).Value2.ToString
+                    sAlias = sAlias.PadRight(100) : sAlias = sAlias.Substring(0, 100)
+                    dgv1.Rows(r).Cells("AliasName").Value = sAlias.Trim
                 Else
                     dgv1.Rows(r).Cells("AliasName").Value = dgv1.Rows(r).Cells("LedgerName").Value
                 End If
@@ -423,9 +423,9 @@ Public Class DataMigration
                 '3. AccountGroup (OPTIONAL) Ledger Group(Any of CustomerS/Supplier)-- Text otherwise leave line blank; must Group- customer or supplier
                 If cboAccountGroup.Text = "<NA>" Then
                     If oRange.Cells(i, AGr).Value2 IsNot Nothing Then
-                        Dim s2 As String = oRange.Cells(i, AGr).Value2.ToString
-                        s2 = s2.PadRight(50) : s2 = s2.Substring(0, 50)
-                        dgv1.Rows(r).Cells("AccountGroup").Value = s2.Trim
+                        Dim sGroup As String = oRange.Cells(i, AGr).Value2.ToString
+                        sGroup = sGroup.PadRight(50) : sGroup = sGroup.Substring(0, 50)
+                        dgv1.Rows(r).Cells("AccountGroup").Value = sGroup.Trim
                     End If
                 Else
                     dgv1.Rows(r).Cells("AccountGroup").Value = cboAccountGroup.Text
@@ -448,33 +448,33 @@ Public Class DataMigration
                 End If
                 '6. GSTIN
                 If oRange.Cells(i, TRN).Value2 IsNot Nothing Then
-                    Dim s5 As String = oRange.Cells(i, TRN).Value2.ToString
-                    s5 = s5.PadRight(20) : s5 = s5.Substring(0, 20)
-                    dgv1.Rows(r).Cells("GSTIN").Value = s5.Trim
+                    Dim sGSTIN As String = oRange.Cells(i, TRN).Value2.ToString
+                    sGSTIN = sGSTIN.PadRight(20) : sGSTIN = sGSTIN.Substring(0, 20)
+                    dgv1.Rows(r).Cells("GSTIN").Value = sGSTIN.Trim
                 End If
                 '7. Address
                 If oRange.Cells(i, Adr).Value2 IsNot Nothing Then
-                    Dim s6 As String = oRange.Cells(i, Adr).Value2.ToString
-                    s6 = s6.PadRight(200) : s6 = s6.Substring(0, 200)
-                    dgv1.Rows(r).Cells("Address").Value = s6.Trim 'get address up to 200 chars
+                    Dim sAddress As String = oRange.Cells(i, Adr).Value2.ToString
+                    sAddress = sAddress.PadRight(200) : sAddress = sAddress.Substring(0, 200)
+                    dgv1.Rows(r).Cells("Address").Value = sAddress.Trim 'get address up to 200 chars
                 End If
                 '8. MobileNo
                 If oRange.Cells(i, Mob).Value2 IsNot Nothing Then
-                    Dim s7 As String = oRange.Cells(i, Mob).Value2.ToString
-                    s7 = s7.PadRight(20) : s7 = s7.Substring(0, 20)
-                    dgv1.Rows(r).Cells("MobileNo").Value = s7.Trim
+                    Dim sMobile As String = oRange.Cells(i, Mob).Value2.ToString
+                    sMobile = sMobile.PadRight(20) : sMobile = sMobile.Substring(0, 20)
+                    dgv1.Rows(r).Cells("MobileNo").Value = sMobile.Trim
                 End If
                 '9. PhoneNo
                 If oRange.Cells(i, PhN).Value2 IsNot Nothing Then
-                    Dim s8 As String = oRange.Cells(i, PhN).Value2.ToString
-                    s8 = s8.PadRight(20) : s8 = s8.Substring(0, 20)
-                    dgv1.Rows(r).Cells("PhoneNo").Value = s8.Trim
+                    Dim sPhone As String = oRange.Cells(i, PhN).Value2.ToString
+                    sPhone = sPhone.PadRight(20) : sPhone = sPhone.Substring(0, 20)
+                    dgv1.Rows(r).Cells("PhoneNo").Value = sPhone.Trim
                 End If
                 '10. EmailId
                 If oRange.Cells(i, EId).Value2 IsNot Nothing Then
-                    Dim s9 As String = oRange.Cells(i, EId).Value2.ToString
-                    s9 = s9.PadRight(30) : s9 = s9.Substring(0, 30)
-                    dgv1.Rows(r).Cells("EmailId").Value = s9.Trim
+                    Dim sEmail As String = oRange.Cells(i, EId).Value2.ToString
+                    sEmail = sEmail.PadRight(30) : sEmail = sEmail.Substring(0, 30)
+                    dgv1.Rows(r).Cells("EmailId").Value = sEmail.Trim
                 End If
             End If
         Next
@@ -519,15 +519,15 @@ Public Class DataMigration
                     AccountGroupID = cn.GetAccountGroupID(dgv1.Rows(i).Cells("AccountGroup").Value)
                 End If
                 If AccountGroupID <> 0 Then
-                    Dim Ledger As String = dgv1.Rows(i).Cells("Type").Value
+                    Dim LedgerType As String = dgv1.Rows(i).Cells("Type").Value
                     Dim IsCrDrSet As Boolean = False
                     Dim CrDr As String = "Cr"
                     ' Type is matched case-insensitively against DR and CR. Any other text leaves
                     ' IsCrDrSet false and the row is skipped silently.
-                    If Ledger.ToUpper = "DR" Then
+                    If LedgerType.ToUpper = "DR" Then
                         IsCrDrSet = True : CrDr = "Dr"
                     End If
-                    If Ledger.ToUpper = "CR" Then
+                    If LedgerType.ToUpper = "CR" Then
                         IsCrDrSet = True : CrDr = "Cr"
                     End If
                     'LEDGER----OPENING BALANCE
@@ -709,10 +709,10 @@ Public Class DataMigration
                         ' The next ID is fetched again for every row because each insert changes
                         ' it. IDs at or below 100 are never handed out here: a table whose next ID
                         ' is 100 or less gets 101.
-                        Dim maxBaseAccountGroupID As Integer = cn.GetMaxID("AccountGroupID", "tblAccountGroup")
-                        If maxBaseAccountGroupID <= 100 Then maxBaseAccountGroupID = 101
+                        Dim AccountGroupID As Integer = cn.GetMaxID("AccountGroupID", "tblAccountGroup")
+                        If AccountGroupID <= 100 Then AccountGroupID = 101
                         sqlAccountGroup = "INSERT INTO [tblAccountGroup] ([AccountGroupID],[AccountGroup],[BaseGroup],[Active]) " & _
-                              " VALUES(" & maxBaseAccountGroupID & ",'" & Replace(dgv2.Rows(i).Cells("AccountGroup1").Value, "'", "''") & "','" & Replace(dgv2.Rows(i).Cells("BaseGroup").Value, "'", "''") & "','True')"
+                              " VALUES(" & AccountGroupID & ",'" & Replace(dgv2.Rows(i).Cells("AccountGroup1").Value, "'", "''") & "','" & Replace(dgv2.Rows(i).Cells("BaseGroup").Value, "'", "''") & "','True')"
                         cn.Execute(sqlAccountGroup)
                     End If
 
