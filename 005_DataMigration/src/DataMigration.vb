@@ -27,8 +27,7 @@ Public Class DataMigration
     Public Const Des = 16
 
     ''' <summary>
-    ''' These values are 1-based column positions on sheet 2. getExcelFile1 uses LNa, ANa and AGr by
-    ''' name but the literals 4 to 10 for the rest, so moving a column means changing both.
+    ''' These values are 1-based column positions on sheet 2 for the ledger grid.
     ''' </summary>
     Public Const LNa As Integer = 1
     Public Const ANa As Integer = 2
@@ -94,7 +93,7 @@ Public Class DataMigration
                 lblStatus.Text = i.ToString & "/" & row.ToString
                 ' A row whose column 1 is empty is skipped entirely, so column 1 also guarantees
                 ' the code read below is not Nothing.
-                If range.Cells(i, 1).Value2 Is Nothing Then Continue For
+                If range.Cells(i, ICo).Value2 Is Nothing Then Continue For
                 Dim r As Integer = dgv.Rows.Add()
                 ' The values go to the grid row just added. Sheet row 2 shows as SlNo 1.
                 dgv.Rows(r).Cells("SlNo").Value = i - 1
@@ -399,7 +398,7 @@ Public Class DataMigration
 
         For i As Integer = 2 To row
             pb.Value = pb.Value + 1
-            If Not range.Cells(i, 1).Value2 Is Nothing Then
+            If Not range.Cells(i, LNa).Value2 Is Nothing Then
                 Dim r As Integer = dgv1.Rows.Add()
                 dgv1.Rows(r).Cells("SlNo1").Value = i - 1
 
@@ -431,8 +430,8 @@ Public Class DataMigration
                 End If
                 ' With <NA>, a blank sheet cell falls back to "Cr", so Type is always filled.
                 If cboDrCr.Text = "<NA>" Then
-                    If Not range.Cells(i, 4).Value2 Is Nothing Then
-                        dgv1.Rows(r).Cells("Type").Value = range.Cells(i, 4).Value2.ToString
+                    If Not range.Cells(i, Tpe).Value2 Is Nothing Then
+                        dgv1.Rows(r).Cells("Type").Value = range.Cells(i, Tpe).Value2.ToString
                     Else
                         dgv1.Rows(r).Cells("Type").Value = "Cr"
                     End If
@@ -440,37 +439,37 @@ Public Class DataMigration
                 Else
                     dgv1.Rows(r).Cells("Type").Value = cboDrCr.Text
                 End If
-                If Not range.Cells(i, 5).Value2 Is Nothing Then
-                    dgv1.Rows(r).Cells("OpBalance").Value = range.Cells(i, 5).Value2.ToString
+                If Not range.Cells(i, OPB).Value2 Is Nothing Then
+                    dgv1.Rows(r).Cells("OpBalance").Value = range.Cells(i, OPB).Value2.ToString
                 Else
                     dgv1.Rows(r).Cells("OpBalance").Value = 0
                 End If
-                If Not range.Cells(i, 6).Value2 Is Nothing Then
-                    Dim TaxRegNo As String = range.Cells(i, 6).Value2.ToString
+                If Not range.Cells(i, TRN).Value2 Is Nothing Then
+                    Dim TaxRegNo As String = range.Cells(i, TRN).Value2.ToString
                     TaxRegNo = TaxRegNo.PadRight(20)
                     TaxRegNo = TaxRegNo.Substring(0, 20)
                     dgv1.Rows(r).Cells("TaxRegNo").Value = TaxRegNo.Trim
                 End If
-                If Not range.Cells(i, 7).Value2 Is Nothing Then
-                    Dim Add As String = range.Cells(i, 7).Value2.ToString
+                If Not range.Cells(i, Adr).Value2 Is Nothing Then
+                    Dim Add As String = range.Cells(i, Adr).Value2.ToString
                     Add = Add.PadRight(200)
                     Add = Add.Substring(0, 200)
                     dgv1.Rows(r).Cells("Address").Value = Add.Trim
                 End If
-                If Not range.Cells(i, 8).Value2 Is Nothing Then
-                    Dim Mob As String = range.Cells(i, 8).Value2.ToString
-                    Mob = Mob.PadRight(20)
-                    Mob = Mob.Substring(0, 20)
-                    dgv1.Rows(r).Cells("MobileNo").Value = Mob.Trim
+                If Not range.Cells(i, Mob).Value2 Is Nothing Then
+                    Dim Mobile As String = range.Cells(i, Mob).Value2.ToString
+                    Mobile = Mobile.PadRight(20)
+                    Mobile = Mobile.Substring(0, 20)
+                    dgv1.Rows(r).Cells("MobileNo").Value = Mobile.Trim
                 End If
-                If Not range.Cells(i, 9).Value2 Is Nothing Then
-                    Dim PhNo As String = range.Cells(i, 9).Value2.ToString
+                If Not range.Cells(i, PhN).Value2 Is Nothing Then
+                    Dim PhNo As String = range.Cells(i, PhN).Value2.ToString
                     PhNo = PhNo.PadRight(20)
                     PhNo = PhNo.Substring(0, 20)
                     dgv1.Rows(r).Cells("PhoneNo").Value = PhNo.Trim
                 End If
-                If Not range.Cells(i, 10).Value2 Is Nothing Then
-                    Dim Mail As String = range.Cells(i, 10).Value2.ToString
+                If Not range.Cells(i, EId).Value2 Is Nothing Then
+                    Dim Mail As String = range.Cells(i, EId).Value2.ToString
                     Mail = Mail.PadRight(30)
                     Mail = Mail.Substring(0, 30)
                     dgv1.Rows(r).Cells("EmailId").Value = Mail.Trim
