@@ -236,7 +236,7 @@ Public Class DataMigration
     End Sub
 
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
-        Dim clsDB As New clsDBConnect
+        Dim clsDB As New clsdbConnect
         pb.Visible = True
         pb.Value = 0
         pb.Maximum = dgv.Rows.Count
@@ -263,7 +263,7 @@ Public Class DataMigration
             ' System. nudBT caps the bulk value at 2.
             If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 1 Then BatchType = "MNF"
             If Val(dgv.Rows(i).Cells("BarcodeType").Value) = 2 Then BatchType = "WS"
-            Dim BatchLoop As Boolean = False
+            Dim SkipItem As Boolean = False
             ' The batch cell is never set when its sheet column is empty. Nothing compares equal
             ' to "" in VB, so such rows write no tblBatch row.
             If Not Batch = "" Then
@@ -276,13 +276,13 @@ Public Class DataMigration
                     ' This message box appears once for each clashing row and halts the loop until
                     ' it is dismissed.
                     MsgBox("Batchcode already Exist,skip this item")
-                    BatchLoop = True
+                    SkipItem = True
                 End If
             End If
 
             ' A clashing batch code skips the rest of the row: no category, manufacturer, cost
             ' center, item or stock rows are written for it. The progress bar still advances.
-            If Not BatchLoop = True Then
+            If Not SkipItem = True Then
                 ' The "<NONE>" and "MAIN" defaults from loading are looked up like any other name.
                 ' The first time one is missing, it is inserted as a real category, manufacturer
                 ' or cost center.
@@ -307,11 +307,11 @@ Public Class DataMigration
                     clsDB.ExecuteQuery(sSql)
                 End If
 
-                Dim Batch1 As String = ""
+                Dim ItemBatchCode As String = ""
                 ' The batch code is kept on the item only for MNF and WS, and the PLU number only
                 ' for WS.
                 If Not BatchType = "System" Then
-                    Batch1 = dgv.Rows(i).Cells("BatchCode").Value
+                    ItemBatchCode = dgv.Rows(i).Cells("BatchCode").Value
                 End If
 
                 Dim PLUNo As String = ""
@@ -319,7 +319,7 @@ Public Class DataMigration
                     PLUNo = dgv.Rows(i).Cells("PLUNO").Value
                 End If
 
-                sSql = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[Description],[MRP],[SRate],[CRate],[PRate],[PVAT],[VAT],[ItemType],[RawMaterial],[ROL],[Rack],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[SIncl],[PIncl],[Active],[Expiry],[SaleUnit],[CRatio],[SRate1],[MRP1],[blnSU]) VALUES(" & ItemId & ",N'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & CatId & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("Description").Value, "'", "''") & "',0," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("VATPer").Value) & "," & Val(dgv.Rows(i).Cells("VATPer").Value) & ",'STOCK ITEM'" & ",'False',0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & MnfId & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','" & BatchType & "','" & Replace(Batch1, "'", "''") & "','" & Replace(PLUNo, "'", "''") & "','True','False','True','False','" & Replace(dgv.Rows(i).Cells("SalesUnit").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("Pack").Value) & ",0,0,'False')"
+                sSql = "INSERT INTO [tblItemMaster] ([ItemID],[ItemCode],[ItemName],[CategoryID],[Category],[Description],[MRP],[SRate],[CRate],[PRate],[PVAT],[VAT],[ItemType],[RawMaterial],[ROL],[Rack],[Unit],[MnfID],[Mnf],[BarCodeType],[BatchCode],[PLUNo],[SIncl],[PIncl],[Active],[Expiry],[SaleUnit],[CRatio],[SRate1],[MRP1],[blnSU]) VALUES(" & ItemId & ",N'" & Replace(dgv.Rows(i).Cells("ItemCode").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("ItemName").Value, "'", "''") & "'," & CatId & ",'" & Replace(dgv.Rows(i).Cells("Category").Value, "'", "''") & "',N'" & Replace(dgv.Rows(i).Cells("Description").Value, "'", "''") & "',0," & Val(dgv.Rows(i).Cells("SRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("PRate").Value) & "," & Val(dgv.Rows(i).Cells("VATPer").Value) & "," & Val(dgv.Rows(i).Cells("VATPer").Value) & ",'STOCK ITEM'" & ",'False',0,'0','" & Replace(dgv.Rows(i).Cells("Unit").Value, "'", "''") & "'," & MnfId & ",'" & Replace(dgv.Rows(i).Cells("MNF").Value, "'", "''") & "','" & BatchType & "','" & Replace(ItemBatchCode, "'", "''") & "','" & Replace(PLUNo, "'", "''") & "','True','False','True','False','" & Replace(dgv.Rows(i).Cells("SalesUnit").Value, "'", "''") & "'," & Val(dgv.Rows(i).Cells("Pack").Value) & ",0,0,'False')"
                 If ExistItem = False Then
                     clsDB.Execute(sSql)
                 End If
@@ -498,7 +498,7 @@ Public Class DataMigration
     Private Sub btnExport1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport1.Click
         Try
 
-            Dim clsDB As New clsDBConnect
+            Dim clsDB As New clsdbConnect
             pb.Visible = True
             pb.Value = 0
             pb.Maximum = dgv1.Rows.Count
@@ -514,21 +514,21 @@ Public Class DataMigration
                 Else
 
                     Dim LType As String = dgv1.Rows(i).Cells("Type").Value
-                    Dim TypeLoop As Boolean = False
+                    Dim ValidType As Boolean = False
                     Dim Type As String = "Cr"
                     ' Only "Dr" or "Cr" in any letter case is accepted. Any other Type skips the
                     ' row.
                     If LType.ToUpper = "DR" Then
-                        TypeLoop = True
+                        ValidType = True
 
                         Type = "Dr"
                     End If
                     If LType.ToUpper = "CR" Then
-                        TypeLoop = True
+                        ValidType = True
 
                         Type = "Cr"
                     End If
-                    If TypeLoop = True Then
+                    If ValidType = True Then
 
                         ' Ledger and alias names are stored in upper case, while the account group
                         ' is stored as typed.
@@ -569,17 +569,15 @@ Public Class DataMigration
     ''' AmountC=500. Returns True when either ExecuteQuery call returns 0, otherwise False.
     ''' </summary>
     Function VoucherInsert(ID As Integer, Ledger As String, DrCr As String, OpBalance As Double) As Boolean
-        Dim clsDB As New clsDBConnect
+        Dim clsDB As New clsdbConnect
         Dim sSql As String
         Dim OpId As Integer
-        Dim Id1 As Integer
 
         Dim ParticularsD As String = "Opening Balance"
         Dim ParticularsC As String = "To " & Ledger
         Dim DrAmoutH As String = "[AmountD]"
         Dim CrAmoutH As String = "[AmountC]"
         OpId = clsDB.GetID("SELECT [LedgerID] FROM [tblLedger] WHERE [LedgerName]='OPENING BALANCE'")
-        Id1 = ID
 
         ' The empty Then branch keeps the default column pairing for "Cr".
         If DrCr.ToUpper = "CR" Then
@@ -588,13 +586,13 @@ Public Class DataMigration
             CrAmoutH = "[AmountD]"
         End If
         Dim AcountId As Integer = clsDB.GetMaxID("[AccountID]", "[tblAccounts]")
-        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & DrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & OpId & ",'Dr'," & Id1 & ",'" & Replace(ParticularsC, "'", "''") & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
+        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & DrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & OpId & ",'Dr'," & ID & ",'" & Replace(ParticularsC, "'", "''") & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
         If clsDB.ExecuteQuery(sSql) = 0 Then
             VoucherInsert = True
         End If
 
         AcountId = clsDB.GetMaxID("[AccountID]", "[tblAccounts]")
-        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & CrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & Id1 & ",'Cr'," & OpId & ",'" & ParticularsD & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
+        sSql = "INSERT INTO [tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[Particulars1]," & CrAmoutH & ",[VchId],[Set],[CostCenterId]) VALUES(" & AcountId & ",'','OpeningBalance','OpeningBalance','" & dtpDate.Value.Date.ToString("s") & "'," & ID & ",'Cr'," & OpId & ",'" & ParticularsD & "','" & Replace(Ledger, "'", "''") & "'," & OpBalance & "," & ID & ",0,1)"
         If clsDB.ExecuteQuery(sSql) = 0 Then
             VoucherInsert = True
         End If
@@ -698,7 +696,7 @@ Public Class DataMigration
 
     Private Sub btnExport2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport2.Click
         Try
-            Dim clsDB As New clsDBConnect
+            Dim clsDB As New clsdbConnect
             pb.Visible = True
             pb.Value = 0
             pb.Maximum = dgv2.Rows.Count
@@ -708,12 +706,12 @@ Public Class DataMigration
                 ' Rows whose base group is "<NA>" or blank are not inserted.
                 If Not BaseGroup = "<NA>" Then
                     If Not BaseGroup = "" Then
-                        Dim AcId As Integer = clsDB.GetMaxID("AccountGroupID", "tblAccountGroup")
+                        Dim AccountGroupId As Integer = clsDB.GetMaxID("AccountGroupID", "tblAccountGroup")
                         ' This keeps IDs up to 100 from ever being assigned here; the first group
                         ' added to a small table gets 101.
-                        If AcId <= 100 Then AcId = 101
+                        If AccountGroupId <= 100 Then AccountGroupId = 101
 
-                        Dim sSql As String = "INSERT INTO [tblAccountGroup] ([AccountGroupID],[AccountGroup],[BaseGroup],[Active])  VALUES(" & AcId & ",'" & Replace(dgv2.Rows(i).Cells("AccountGroup1").Value, "'", "''") & "','" & Replace(dgv2.Rows(i).Cells("BaseGroup").Value, "'", "''") & "','True')"
+                        Dim sSql As String = "INSERT INTO [tblAccountGroup] ([AccountGroupID],[AccountGroup],[BaseGroup],[Active])  VALUES(" & AccountGroupId & ",'" & Replace(dgv2.Rows(i).Cells("AccountGroup1").Value, "'", "''") & "','" & Replace(dgv2.Rows(i).Cells("BaseGroup").Value, "'", "''") & "','True')"
                         clsDB.Execute(sSql)
                     End If
                 End If
